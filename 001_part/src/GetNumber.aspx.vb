@@ -41,7 +41,7 @@ Public Class GetNumber
       Catch ex As Exception
          ' A read failure is logged and leaves the last line empty, which the check below treats
          ' as today.
-         LogError(ex)
+         Common.LogError(ex)
       End Try
       If Not String.IsNullOrEmpty(strLastLine) Then
          ' Each log line starts with a date written as dd.MM.yyyy. It is split on the current
@@ -77,7 +77,7 @@ Public Class GetNumber
 
       ' Open database
       If (Session("dbApplication") Is Nothing) Then
-         LoadDatabase(m_dbApplication)
+         Common.LoadDatabase(m_dbApplication)
          If (m_dbApplication Is Nothing) Then
             lblAlert.Visible = True
             lblAlert.Text = Resources.Resource.msgDbProblem

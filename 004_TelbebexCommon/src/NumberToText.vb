@@ -101,18 +101,18 @@ Public Class NumberToText
     Public Shared Function Convert(ByVal value As Double, ByVal lang As TLanguage, ByVal country As TCountry) As String
         Dim strFromNumberToText As String = String.Empty
         Select Case country
-            Case TCountry.BG
+            Case TCountry.Bulgaria
                 ' m_Language must be set before converting, because the lookup helpers read it
                 ' instead of taking the language as a parameter.
                 m_Language = Conv_Language.Bulgarian
 
                 strFromNumberToText = NumberToTextBG(value)
-            Case TCountry.RU
+            Case TCountry.Russia
                 m_Language = Conv_Language.Russian
 
                 strFromNumberToText = dig2word(value, Conv_Currency.RUB)
-            ' UA gives English wording with Kenyan shilling names.
-            Case (TCountry.UA)
+            ' Kenya gives English wording with Kenyan shilling names.
+            Case (TCountry.Kenya)
                 m_Language = Conv_Language.English
 
                 strFromNumberToText = dig2word(value, Conv_Currency.KSH)

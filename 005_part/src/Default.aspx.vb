@@ -130,7 +130,7 @@ Partial Class _Default
 
             Common.CheckCode(counter, cs)
 
-            If (cs<>Common.ResultStatus.None) Then
+            If (cs<>Common.ResultStatus.Invalid) Then
                 res=Common.GetReservation(counter, True)
                 Dim partner As TPartner=co.GetPartnerDetails(m_dbApplication, res.PartnerID)
 
@@ -243,7 +243,7 @@ Partial Class _Default
             Select Case status
                 Case Common.ResultStatus.Expired
                     lblAlert.InnerText=[Resources].Resource.msgCodeExpired
-                Case Common.ResultStatus.Closed
+                Case Common.ResultStatus.Pending
                     lblAlert.InnerText=[Resources].Resource.msgPlsWait
                 Case Else
                     lblAlert.InnerText=[Resources].Resource.msgInvalidCode
@@ -279,7 +279,7 @@ Partial Class _Default
         Dim status As Common.ResultStatus
         Common.CheckCode(code, status)
 
-        If (status<>Common.ResultStatus.None) Then
+        If (status<>Common.ResultStatus.Invalid) Then
             Session("orderCode")=code
         Else
             lblAlert.InnerText=[Resources].Resource.msgInvalidCode

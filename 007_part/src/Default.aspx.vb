@@ -229,7 +229,7 @@ Public Class _Default
         Dim expire As Common.ResultStatus
         If oCode > 0 Then
             Common.CheckCode(oCode, expire)
-            If expire <> Common.ResultStatus.InvalidCode Then
+            If expire <> Common.ResultStatus.Invalid Then
                 partner = myCommon.GetPartnerDetails(m_dbApplication, Common.GetReservation(oCode, True).PartnerID)
                 m_priceColumn = partner.PriceColumn
                 m_discount = partner.Discount
@@ -336,7 +336,7 @@ Public Class _Default
             Me.Session.Item("orderCode") = oCode
         Else
             Select Case expire
-                Case Common.ResultStatus.CodeExpired
+                Case Common.ResultStatus.Expired
                     MessageBox(Resources.Resource.msgCodeExpired)
                     Exit Sub
                 Case Common.ResultStatus.Pending
@@ -410,7 +410,7 @@ Public Class _Default
         Dim expire As Common.ResultStatus
         Common.CheckCode(orderCode, expire)
 
-        If expire <> Common.ResultStatus.InvalidCode Then
+        If expire <> Common.ResultStatus.Invalid Then
             Me.Session("orderCode") = orderCode
         Else
             MessageBox(Resources.Resource.msgOrderCode)
