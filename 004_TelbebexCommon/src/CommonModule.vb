@@ -1366,7 +1366,7 @@ Public Module CommonModule
     '***                  Method - error calling method 
     '*** Creation date:   30.07.2004
     Public Sub WriteError(ByVal Ex As Exception, ByVal Method As String)
-        Dim MyAss As String = Regex.Replace(GetType(CommonModule).Assembly.CodeBase, "file:///", "")
+        Dim MyAss As String = New Uri(GetType(CommonModule).Assembly.CodeBase).LocalPath
         Dim ass As AssemblyName = AssemblyName.GetAssemblyName(MyAss)
         Dim AssInfo As String = ""
 

@@ -671,7 +671,7 @@ Public Class NumberToText
             '// FIND THE CURRENT THOUSAND STRING BEING USED
             CurrentThousand = CType(L1.Substring(ThousandLoop * 3 - 3, 3), Integer)
             CurrentHundred = CType(CurrentThousand \ 100, Byte)
-            CurrentTens = CType(CurrentThousand Mod 100 \ 10, Byte)
+            CurrentTens = CType((CurrentThousand Mod 100) \ 10, Byte)
             CurrentOnes = CType(CurrentThousand Mod 10, Byte)
             CurrentTeens = CType(CurrentThousand Mod 100, Byte)
             AddAnd = True

@@ -1,7 +1,7 @@
 Imports System.Web.UI.HtmlControls
 Imports System.Web.UI.WebControls
 
-Partial Class Confirm
+Partial Public Class Confirm
     Inherits PageBase
     Implements System.Web.SessionState.IRequiresSessionState
     Private m_database As Telbebex.Data.Database

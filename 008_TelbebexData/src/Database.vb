@@ -2,7 +2,7 @@ Imports System.Data.Common
 Imports System.Data.OracleClient
 Imports System.Data.SqlClient
 Imports System.Text
-Imports MySql.Data.MySqlClient
+Imports MySqlConnector
 
 ''' <summary>
 ''' Data layer over one database. SQL comes with ? placeholders, filled in order from the values.
@@ -29,8 +29,8 @@ Public Class Database
                 m_factory = SqlClientFactory.Instance
                 m_connectionString = String.Format("Data Source={0};Initial Catalog={1};User ID={2};Password={3}", server, databaseName, user, password)
             Case DatabaseTypes.MySQL
-                m_factory = MySqlClientFactory.Instance
-                m_connectionString = String.Format("Server={0};Database={1};Uid={2};Pwd={3};CharSet=utf8", server, databaseName, user, password)
+                m_factory = MySqlConnectorFactory.Instance
+                m_connectionString = String.Format("Server={0};Database={1};Uid={2};Pwd={3};CharSet=utf8mb4", server, databaseName, user, password)
             Case Else
                 m_factory = OracleClientFactory.Instance
                 m_connectionString = String.Format("Data Source=(DESCRIPTION=(ADDRESS=(PROTOCOL=TCP)(HOST={0})(PORT=1521))(CONNECT_DATA=(SID={1})));User ID={2};Password={3}", server, oracleSid, user, password)

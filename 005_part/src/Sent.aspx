@@ -1,0 +1,10 @@
+<%@ Page Inherits="Sent, CyberCafe.Mobile" AutoEventWireup="false" %>
+<html>
+<head><title><%# Resources.Resource.msgOrederSendShort %></title></head>
+<body>
+    <form id="form1" runat="server">
+        <p><%# Resources.Resource.msgOrederSend %></p>
+        <p><input type="submit" id="submit" runat="server" value="OK" /></p>
+    </form>
+</body>
+</html>
