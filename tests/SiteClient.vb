@@ -103,3 +103,29 @@ Public Class SiteClient
         Return Regex.Match(Html, "name=""" & name & """[^>]*value=""([^""]*)""").Groups(1).Value
     End Function
 End Class
+
+''' <summary>The laid-out site on this machine, its resources and its codes.</summary>
+Public Class Site
+    Public Shared ReadOnly Dir As String = If(Environment.GetEnvironmentVariable("SITE_DIR"),
+        Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "site")))
+    Private Shared ReadOnly random As New Random()
+
+    Public Shared Function Bg(ByVal key As String) As String
+        Return Resources.Resource.ResourceManager.GetString(key, New Globalization.CultureInfo("bg-BG"))
+    End Function
+
+    Public Shared Function ConfigFile(ByVal name As String) As String
+        Return Path.Combine(Dir, "Config", name)
+    End Function
+
+    ''' <summary>Writes a code into Config/codes.log as GetNumber does, and has SystemSpy load it.</summary>
+    Public Shared Function NewCode(ByVal table As Integer, ByVal partner As Integer, Optional ByVal day As Date = Nothing) As Integer
+        Dim code As Integer = random.Next(10000, 99999)
+        If day = Nothing Then day = Date.Now
+        File.AppendAllText(ConfigFile("codes.log"), day.ToString("dd.MM.yyyy") & " " & code & " " & table & " " & partner & " 1" & vbLf)
+        Dim spy As New SiteClient()
+        spy.Get("SystemSpy.aspx")
+        spy.Click("btnLoad")
+        Return code
+    End Function
+End Class

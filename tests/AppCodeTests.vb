@@ -1,0 +1,119 @@
+Imports Telbebex.Data
+
+Public Class CommonCodeTests
+    ''' <summary>Common as Global.asax starts it, with the stand-in database's settings file.</summary>
+    Friend Shared Function StartCommon() As Database
+        Common.Init(CryptoTests.TempFolder())
+        Directory.CreateDirectory(Path.Combine(Common.appPath, "Config"))
+        File.Copy(Path.Combine(Site.Dir, "..", "stubs", "database", "LiteApp.config"), Path.Combine(Common.appPath, "Config", "LiteApp.config"))
+        Common.InitDatabase()
+        Dim db As Database = Nothing
+        Common.LoadDatabase(db)
+        Return db
+    End Function
+
+    <Theory>
+    <InlineData(0, TDBAccessTypePro.MSAccess)>
+    <InlineData(1, TDBAccessTypePro.MSSqlServer)>
+    <InlineData(2, TDBAccessTypePro.MySql)>
+    <InlineData(3, TDBAccessTypePro.MSSqlServer)>
+    <InlineData(4, TDBAccessTypePro.Oracle)>
+    Public Sub InitDatabaseReadsEveryField(ByVal value As Integer, ByVal expected As TDBAccessTypePro)
+        Common.Init(CryptoTests.TempFolder())
+        Directory.CreateDirectory(Path.Combine(Common.appPath, "Config"))
+        File.WriteAllText(Path.Combine(Common.appPath, "Config", "LiteApp.config"), "[DatabaseType]" & vbCrLf & "Value=" & value & vbCrLf &
+            "[ServerName]" & vbCrLf & "Value=srv" & vbCrLf & "[DatabaseName]" & vbCrLf & "Value=db" & vbCrLf & "[UserName]" & vbCrLf &
+            "Value=usr" & vbCrLf & "[Password]" & vbCrLf & "Value=pwd" & vbCrLf & "[DatabasePath]" & vbCrLf & "Value=C:\db" & vbCrLf)
+        Common.InitDatabase()
+        Assert.Equal(expected, Common.dbType)
+        Assert.Equal(New String() {"srv", "db", "usr", "pwd", "C:\db"}, New String() {Common.dbServerName, Common.dbName, Common.dbUserName, Common.dbPassword, Common.dbPath})
+    End Sub
+
+    <Fact>
+    Public Sub GetCodeReservesTheTableForTheOperatorFoundByPassword()
+        Dim db As Database = StartCommon()
+        Dim operatorID As Integer = CInt(db.ExecuteScalar("SELECT ID FROM Users WHERE Password = ? ", Crypto.EncryptText("1234")))
+        Assert.Equal(0, CInt(db.ExecuteScalar("SELECT ID FROM Users WHERE Password = ? ", Crypto.EncryptText("4321"))))
+        Dim code As Integer = Common.GetCode(2, 1, operatorID)
+        Assert.InRange(code, 10000, 99999)
+        Dim entry As Common.reservationEntry = Common.GetReservation(code, True)
+        Assert.Equal(New Integer() {2, 1, 1}, New Integer() {entry.TableID, entry.PartnerID, entry.OperatorID})
+        Assert.False(entry.Active)
+    End Sub
+
+    <Fact>
+    Public Sub CheckCodeTellsUnknownPendingExpiredAndValid()
+        Common.Init(CryptoTests.TempFolder())
+        Dim status As Common.ResultStatus
+        Assert.False(Common.CheckCode(12345, status))
+        Assert.Equal(Common.ResultStatus.Invalid, status)
+
+        Dim code As Integer = Common.GetCode(1, 1, 1)
+        status = Common.ResultStatus.Allowed
+        Assert.True(Common.CheckCode(code, status))
+
+        Common.GetReservation(code, False)
+        Assert.False(Common.CheckCode(code, status))
+        Assert.Equal(Common.ResultStatus.Pending, status)
+
+        Dim entry As Common.reservationEntry = Common.GetReservation(code, True)
+        entry.Pending = Date.Now.AddHours(-2) : entry.Expire = Date.Now.AddHours(-1)
+        Common.AllReservations(code) = entry
+        Assert.False(Common.CheckCode(code, status))
+        Assert.Equal(Common.ResultStatus.Expired, status)
+
+        entry.Active = False
+        Common.AllReservations(code) = entry
+        Assert.True(Common.CheckCode(code, status))
+    End Sub
+
+    <Fact>
+    Public Sub GetReservationStartsTheCodeUnlessItIsAReport()
+        Common.Init(CryptoTests.TempFolder())
+        Dim code As Integer = Common.GetCode(1, 2, 1)
+        Dim before As Common.reservationEntry = Common.GetReservation(code, True)
+        Assert.Equal(before, Common.GetReservation(code, True))
+        Assert.False(Common.GetReservation(code, True).Active)
+
+        Dim used As Common.reservationEntry = Common.GetReservation(code, False)
+        Assert.True(used.Active)
+        Assert.InRange(used.Pending, Date.Now.AddSeconds(50), Date.Now.AddMinutes(1))
+        Assert.InRange(used.Expire, Date.Now.AddHours(4).AddMinutes(-1), Date.Now.AddHours(4))
+        Assert.Equal(used, Common.GetReservation(code, True))
+        Assert.Equal(0, Common.GetReservation(12345, False).TableID)
+    End Sub
+
+    <Fact>
+    Public Sub RemoveExpiredDropsCodesPastTheCleanTime()
+        Common.Init(CryptoTests.TempFolder())
+        Dim old As Integer = Common.GetCode(1, 1, 1)
+        Dim recent As Integer = Common.GetCode(1, 1, 1)
+        Dim entry As Common.reservationEntry = Common.GetReservation(old, True)
+        entry.Expire = Date.Now.AddHours(-2)
+        Common.AllReservations(old) = entry
+        entry.Expire = Date.Now.AddMinutes(-30)
+        Common.AllReservations(recent) = entry
+        Common.RemoveExpired()
+        Assert.False(Common.AllReservations.Contains(old))
+        Assert.True(Common.AllReservations.Contains(recent))
+    End Sub
+
+    <Fact>
+    Public Sub CleanUpThreadDropsUsedCodesWithoutOrders()
+        Dim db As Database = StartCommon()
+        db.ExecuteNonQuery("DELETE FROM Operations WHERE OperType = 33 AND ObjectID = ?", 101)
+        Dim used As Integer = Common.GetCode(101, 1, 1)
+        Dim unused As Integer = Common.GetCode(101, 1, 1)
+        Common.GetReservation(used, False)
+        Dim cleaner As New Threading.Thread(AddressOf Common.CleanExpiredCodes)
+        cleaner.IsBackground = True
+        cleaner.Start()
+        Try
+            Threading.Thread.Sleep(1500)
+            Assert.False(Common.AllReservations.Contains(used))
+            Assert.True(Common.AllReservations.Contains(unused))
+        Finally
+            cleaner.Abort()
+        End Try
+    End Sub
+End Class
