@@ -28,7 +28,7 @@ Public Class SiteClient
     Public Function Post(ByVal fields As IDictionary(Of String, String), Optional ByVal fileField As String = Nothing,
                          Optional ByVal fileName As String = Nothing, Optional ByVal fileText As String = Nothing) As String
         Dim all As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(Html, "<input type=""hidden"" name=""([^""]+)""[^>]*? value=""([^""]*)""")
+        For Each m As Match In Regex.Matches(Html, "<input type=""hidden""[^>]*? name=""([^""]+)""[^>]*? value=""([^""]*)""")
             all(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
         Next
         For Each kv In fields
@@ -94,6 +94,11 @@ Public Class SiteClient
         End Using
         resp.Close()
         Return Html
+    End Function
+
+    ''' <summary>The name of the quantity list beside a good's hidden ID in the current page.</summary>
+    Public Function QttyList(ByVal goodID As Integer) As String
+        Return "cmbQtty_" & Regex.Match(Html, "name=""hid_(\w+)"" value=""" & goodID & """").Groups(1).Value
     End Function
 
     ''' <summary>The value of a text input, or the selected value of a select list, in the current page.</summary>
