@@ -1,4 +1,5 @@
 Imports Telbebex.Data
+Imports System.Text.RegularExpressions
 
 Public Class MobileOrderTests
     Private ReadOnly db As Database = DatabaseTests.StandIn()
@@ -75,6 +76,12 @@ Public Class MobileOrderTests
         Assert.DoesNotContain("name=""submit""", guest.Html)
         guest.Click("submitBack")
         Assert.Contains("name=""btnOrder""", guest.Html)
+
+        guest.Click("btnOrder", Fields(code, guest.QttyList(4), "2"))
+        guest.Click("submitBack")
+        Assert.Contains("<option selected=""selected"" value=""2"">2</option>", guest.Html)
+        guest.Click("btnOrder", Fields(code, guest.QttyList(4), "3"))
+        Assert.Contains("<td>Sandwich</td><td align=""right"">3,50</td><td align=""right"">3</td>", guest.Html)
     End Sub
 
     <Fact>
@@ -108,5 +115,107 @@ Public Class MobileOrderTests
         Assert.Contains(Site.Bg("msgReqBar"), guest.Html)
         guest.Click("btnPayment")
         Assert.Equal(before + 1, CInt(db.ExecuteScalar(bills, pattern)))
+    End Sub
+End Class
+
+Public Class DesktopOrderTests
+    Private ReadOnly db As Database = DatabaseTests.StandIn()
+
+    <Fact>
+    Public Sub MenuShowsGroupLinksGoodsAndLanguageImages()
+        Dim guest As New SiteClient()
+        guest.Get("Desktop/Default.aspx")
+        Assert.Contains("<span id=""lblGroup"">Coffee</span>", guest.Html)
+        Assert.Contains(">Espresso</td>", guest.Html)
+        Assert.Contains("Default.aspx?gid=2", guest.Html)
+        Assert.DoesNotContain("Default.aspx?gid=5", guest.Html)
+        Assert.Contains("src=""../images/bg-BG/middle_bottomAdd.jpg""", guest.Html)
+        Assert.Contains("src=""../images/bg-BG/right_VIPright.jpg""", guest.Html)
+        guest.Get("Desktop/Default.aspx?gid=2")
+        Assert.Contains("<span id=""lblGroup"">Drinks</span>", guest.Html)
+        Assert.Contains(">Cola</td>", guest.Html)
+        Assert.DoesNotContain(">Espresso</td>", guest.Html)
+    End Sub
+
+    <Fact>
+    Public Sub GuestAddsDeletesAndOrders()
+        db.ExecuteNonQuery("DELETE FROM Operations WHERE ObjectID = ?", 2)
+        Dim code As Integer = Site.NewCode(2, 1)
+        Dim guest As New SiteClient()
+        guest.Get("Desktop/Default.aspx?gid=2")
+        guest.Click("btnAdd", New Dictionary(Of String, String) From {{"tbCode", "1"}, {guest.QttyList(2), "2"}})
+        Assert.Contains("alert('" & Site.Bg("msgInvalidCode") & "')", guest.Html)
+        Assert.Contains(Site.Bg("msgNoAddProducts"), guest.Html)
+
+        guest.Click("btnAdd", New Dictionary(Of String, String) From {{"tbCode", CStr(code)}, {guest.QttyList(2), "2"}, {guest.QttyList(1), "1"}})
+        Assert.Contains(">Cola</a></td><td align=""right"">2</td><td align=""right"">2,50</td>", guest.Html)
+        Assert.Contains(Site.Bg("strTotal") & " 6,20 " & Site.Bg("strCurrency"), guest.Html)
+
+        guest.Click("btnDel", New Dictionary(Of String, String) From {{"chkItem_2", "on"}})
+        Assert.DoesNotContain(">Cola</a>", guest.Html)
+        Assert.Contains(">Water</a>", guest.Html)
+
+        guest.Click("btnOrder")
+        Assert.Contains("alert('" & Site.Bg("msgOrederSend") & "')", guest.Html)
+        Assert.Contains(Site.Bg("msgNoAddProducts"), guest.Html)
+        Dim rows As DataTable = db.ExecuteDataset("SELECT GoodID, PartnerID, OperatorID, Qtty FROM Operations WHERE OperType = 33 AND ObjectID = ?", 2).Tables(0)
+        Assert.Equal(New Object() {1, 1, 1, 1.0}, rows.Rows.Cast(Of DataRow).Single().ItemArray)
+        Assert.Contains("<td align=""left"">Water</td><td align=""right"">1</td>", guest.Html)
+
+        guest.Click("btnPayment")
+        Assert.Contains("alert('" & Site.Bg("msgReqBar") & "')", guest.Html)
+    End Sub
+
+    <Fact>
+    Public Sub PendingCodeWaits()
+        Dim code As Integer = Site.NewCode(2, 1)
+        Dim guest As New SiteClient()
+        guest.Get("Desktop/Default.aspx?gid=2")
+        guest.Click("btnAdd", New Dictionary(Of String, String) From {{"tbCode", CStr(code)}, {guest.QttyList(1), "1"}})
+        guest.Click("btnOrder")
+        guest.Click("btnAdd", New Dictionary(Of String, String) From {{"tbCode", CStr(code)}, {guest.QttyList(1), "1"}})
+        Assert.Contains("alert('" & Site.Bg("msgPlsWait") & "')", guest.Html)
+    End Sub
+End Class
+
+Public Class ServiceModeTests
+    Private ReadOnly db As Database = DatabaseTests.StandIn()
+
+    Private Shared Sub SetServiceMode(ByVal mode As String)
+        Dim config As String = Path.Combine(Site.Dir, "Web.config")
+        File.WriteAllText(config, Regex.Replace(File.ReadAllText(config), "key=""ServiceMode"" value=""\d""", "key=""ServiceMode"" value=""" & mode & """"))
+        Threading.Thread.Sleep(3000)
+    End Sub
+
+    <Fact>
+    Public Sub WaiterLogsInAndOrdersForATable()
+        Dim waiter As New SiteClient()
+        waiter.Get("Service/Default.aspx")
+        Assert.Equal("/Desktop/Default.aspx", waiter.Url.AbsolutePath)
+
+        db.ExecuteNonQuery("DELETE FROM Operations WHERE ObjectID = ?", 101)
+        SetServiceMode("1")
+        Try
+            waiter.Get("/")
+            Assert.Equal("/Service/Default.aspx", waiter.Url.AbsolutePath)
+            Assert.Contains(">Drinks - Coffee</td>", waiter.Html)
+
+            waiter.Click("btnOrder", New Dictionary(Of String, String) From {{waiter.QttyList(3), "1"}})
+            Assert.Contains("alert('" & Site.Bg("msgValidPass") & "')", waiter.Html)
+            waiter.Click("btnLogin", New Dictionary(Of String, String) From {{"tbPassword", "4321"}})
+            Assert.Contains("alert('" & Site.Bg("msgInvalidPass") & "')", waiter.Html)
+            waiter.Click("btnLogin", New Dictionary(Of String, String) From {{"tbPassword", "1234"}})
+            Assert.Contains("<span id=""lblOperatorName"">Waiter</span>", waiter.Html)
+
+            waiter.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "cmbRegions"}, {"cmbRegions", "101-200"}})
+            Assert.Contains("<option value=""101"">Table 101</option>", waiter.Html)
+            waiter.Click("btnOrder", New Dictionary(Of String, String) From {{"cmbTable", "101"}, {waiter.QttyList(3), "2"}})
+            Assert.Contains("alert('" & Site.Bg("msgOrederSendShort") & "')", waiter.Html)
+            Dim rows As DataTable = db.ExecuteDataset("SELECT GoodID, PartnerID, OperatorID, Qtty FROM Operations WHERE OperType = 33 AND ObjectID = ?", 101).Tables(0)
+            Assert.Equal(New Object() {3, 1, 1, 2.0}, rows.Rows.Cast(Of DataRow).Single().ItemArray)
+            Assert.Contains("<td>Espresso</td><td>2</td><td>1,80</td><td>Table 101</td>", waiter.Html)
+        Finally
+            SetServiceMode("0")
+        End Try
     End Sub
 End Class

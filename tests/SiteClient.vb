@@ -24,12 +24,20 @@ Public Class SiteClient
         Return Send(Request(New Uri(BaseUrl, path), "GET"))
     End Function
 
-    ''' <summary>Posts the current page's form: its hidden fields, overridden and extended by fields.</summary>
+    ''' <summary>Posts the current page's form as a browser does (hidden and text inputs, ticked boxes, selected options), overridden and extended by fields.</summary>
     Public Function Post(ByVal fields As IDictionary(Of String, String), Optional ByVal fileField As String = Nothing,
                          Optional ByVal fileName As String = Nothing, Optional ByVal fileText As String = Nothing) As String
         Dim all As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(Html, "<input type=""hidden""[^>]*? name=""([^""]+)""[^>]*? value=""([^""]*)""")
-            all(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+        For Each m As Match In Regex.Matches(Html, "<input ([^>]*)>")
+            Dim type As String = Attribute(m.Value, "type")
+            If (type = "hidden" OrElse type = "text" OrElse (type = "checkbox" AndAlso m.Value.Contains("checked"))) AndAlso Attribute(m.Value, "name") <> "" Then
+                all(Attribute(m.Value, "name")) = WebUtility.HtmlDecode(If(Attribute(m.Value, "value"), "on"))
+            End If
+        Next
+        For Each m As Match In Regex.Matches(Html, "<select name=""([^""]+)""[\s\S]*?</select>")
+            Dim selected As Match = Regex.Match(m.Value, "<option selected=""selected"" value=""([^""]*)""")
+            If Not selected.Success Then selected = Regex.Match(m.Value, "<option value=""([^""]*)""")
+            If selected.Success Then all(m.Groups(1).Value) = WebUtility.HtmlDecode(selected.Groups(1).Value)
         Next
         For Each kv In fields
             all(kv.Key) = kv.Value
@@ -60,13 +68,18 @@ Public Class SiteClient
     ''' <summary>Posts the form as a click on the named button (an image button sends its x and y).</summary>
     Public Function Click(ByVal button As String, Optional ByVal fields As IDictionary(Of String, String) = Nothing) As String
         Dim all As New Dictionary(Of String, String)(If(fields, New Dictionary(Of String, String)))
-        If Regex.IsMatch(Html, "type=""image"" name=""" & button & """") Then
+        If Regex.IsMatch(Html, "<input [^>]*name=""" & button & """[^>]*type=""image""") Then
             all(button & ".x") = "1"
             all(button & ".y") = "1"
         Else
             all(button) = Regex.Match(Html, "name=""" & button & """ value=""([^""]*)""").Groups(1).Value
         End If
         Return Post(all)
+    End Function
+
+    Private Shared Function Attribute(ByVal tag As String, ByVal name As String) As String
+        Dim m As Match = Regex.Match(tag, " " & name & "=""([^""]*)""")
+        Return If(m.Success, m.Groups(1).Value, Nothing)
     End Function
 
     Private Function Request(ByVal target As Uri, ByVal method As String) As HttpWebRequest

@@ -23,8 +23,8 @@
                     <input type="image" id="btnVIP" runat="server" alt="VIP" />
                     <asp:Label ID="lblVipClientName" runat="server" />
                     <table id="myCurrentOrder" runat="server" width="100%"></table>
-                    <input type="image" id="btnDel" runat="server" alt="Delete" />
-                    <input type="image" id="btnOrder" runat="server" alt="Order" />
+                    <input type="image" id="btnDel" runat="server" alt="Delete" enableviewstate="false" />
+                    <input type="image" id="btnOrder" runat="server" alt="Order" enableviewstate="false" />
                     <table id="myOrderTabBorder" runat="server" visible="false" width="100%">
                         <tr><td><table id="myOrder" runat="server" width="100%"></table></td></tr>
                     </table>

@@ -100,10 +100,10 @@ Public Class _Default
                     If m_orders.Contains(dr("ID")) And editEnabled Then
                         ddlQuantity.SelectedValue = CType(m_orders.Item(dr("ID")), OrderData).Qtty
                     Else
-                        ddlQuantity.SelectedValue = 0
+                        ddlQuantity.SelectedIndex = 0
                     End If
                 Else
-                    ddlQuantity.SelectedValue = 0
+                    ddlQuantity.SelectedIndex = 0
                 End If
                 ddlQuantity.Width = CInt("40")
                 tcVI.Controls.Add(ddlQuantity)
