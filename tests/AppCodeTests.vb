@@ -117,3 +117,92 @@ Public Class CommonCodeTests
         End Try
     End Sub
 End Class
+
+Public Class CommonOrderTests
+    Private ReadOnly db As Database = CommonCodeTests.StartCommon()
+    Private ReadOnly co As New Common()
+
+    Private Function Basket(ByVal qtty As Double) As Hashtable
+        Dim item As New OrderData With {.GoodID = 4, .Qtty = qtty}
+        Return New Hashtable From {{item.GoodID, item}}
+    End Function
+
+    <Fact>
+    Public Sub AddLightOrderRecordsRowsAndThePrintServerMessage()
+        db.ExecuteNonQuery("DELETE FROM Operations WHERE ObjectID = ?", 101)
+        Dim lastID As Object = db.ExecuteScalar("SELECT MAX(ID) FROM Operations")
+        Dim entry As New Common.reservationEntry With {.TableID = 101, .PartnerID = 2, .OperatorID = 1}
+        Assert.True(co.AddLightOrder(db, Basket(2), entry))
+        Assert.Equal("PrintServer-127.0.0.1:PU" & ChrW(1) & "2" & ChrW(1) & "101" & ChrW(1) & "1" & ChrW(1) & If(IsDBNull(lastID), "1", CStr(lastID)) & ChrW(1),
+                     db.ExecuteScalar("SELECT Message FROM InternalLog ORDER BY ID DESC"))
+        Dim row As DataRow = db.ExecuteDataset("SELECT GoodID, Qtty, Lot, Date FROM Operations WHERE OperType = 33 AND ObjectID = ?", 101).Tables(0).Rows(0)
+        Assert.Equal(New Object() {4, 2.0, "2", Date.Today}, row.ItemArray)
+    End Sub
+
+    <Fact>
+    Public Sub AddLightOrderReportsAFailedRow()
+        Dim entry As New Common.reservationEntry With {.TableID = 101, .PartnerID = 2, .OperatorID = 1}
+        Assert.False(co.AddLightOrder(db, Basket(Double.NaN), entry))
+        Assert.True(File.Exists(Path.Combine(Common.appPath, "Config", "error.log")))
+    End Sub
+
+    ''' <summary>
+    ''' Mono's System.Web, at its first HTML encoding outside a site, swaps the configuration
+    ''' system for its web one, and this process's appSettings are gone; the test puts it back.
+    ''' </summary>
+    <Fact>
+    Public Sub GetMyOrderListsTheRowsAndTheirTotal()
+        Dim configSystem As Reflection.FieldInfo = GetType(Configuration.ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim saved As Object = configSystem.GetValue(Nothing)
+        Try
+            ListsTheRowsAndTheirTotal()
+        Finally
+            configSystem.SetValue(Nothing, saved)
+        End Try
+    End Sub
+
+    Private Sub ListsTheRowsAndTheirTotal()
+        db.ExecuteNonQuery("DELETE FROM Operations WHERE ObjectID = ?", 101)
+        Dim code As Integer = Common.GetCode(101, 1, 1)
+        Dim border As New HtmlControls.HtmlTable() With {.Visible = False}
+        Dim tab As New HtmlControls.HtmlTable()
+        Assert.Equal(0, co.GetMyOrder(db, border, tab, CStr(code), "PriceOut2"))
+        Assert.Equal(Resources.Resource.msgNoOrders, tab.Rows(0).Cells(0).InnerText)
+        Assert.False(border.Visible)
+
+        db.ExecuteNonQuery("INSERT INTO Operations (OperType, Acct, GoodID, PartnerID, ObjectID, OperatorID, Qtty, Sign, PriceIn, PriceOut, VATIn, VATOut, Discount, CurrencyID, Date, LotID, SrcDocID, UserID, UserRealTime, Lot, Note) VALUES (33, 0, 4, 1, 101, 1, 2, 0, 0, 0, 0, 0, 0, 1, NOW(), 1, 0, 1, NOW(), '1', '')")
+        tab = New HtmlControls.HtmlTable()
+        Assert.Equal(1, co.GetMyOrder(db, border, tab, CStr(code), "PriceOut2", True))
+        Assert.True(border.Visible)
+        Assert.Equal(New String() {"Sandwich", "2", "3.50"}, tab.Rows(1).Cells.Cast(Of HtmlControls.HtmlTableCell).Select(Function(c) c.InnerText).ToArray())
+        Assert.Equal("7.00", tab.Rows(2).Cells(1).InnerText)
+
+        tab = New HtmlControls.HtmlTable()
+        Assert.Equal(0, co.GetMyOrder(db, border, tab, "nonsense", "PriceOut2"))
+        Assert.Equal(Resources.Resource.msgNoOrders, tab.Rows(0).Cells(0).InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub GetParentsNamesTheGroupsAbove()
+        Assert.Equal("Drinks - ", co.GetParents(db, "002001"))
+        Assert.Equal("", co.GetParents(db, "002"))
+        Assert.Equal(" - ", co.GetParents(db, "009001"))
+    End Sub
+
+    <Fact>
+    Public Sub GetPartnerDetailsPicksThePriceColumnOfThePriceGroup()
+        db.ExecuteNonQuery("DELETE FROM Partners WHERE ID = ?", 99)
+        db.ExecuteNonQuery("INSERT INTO Partners (ID, Company, PriceGroup, Discount) VALUES (?, ?, ?, ?)", 99, "Group test", 0, 5.5)
+        Try
+            For group As Integer = 0 To 9
+                db.ExecuteNonQuery("UPDATE Partners SET PriceGroup = ? WHERE ID = ?", group, 99)
+                Dim partner As TPartner = co.GetPartnerDetails(db, 99)
+                Assert.Equal("PriceOut" & (group + 1), partner.PriceColumn)
+                Assert.Equal(5.5, partner.Discount)
+                Assert.Equal("Group test", partner.Name)
+            Next
+        Finally
+            db.ExecuteNonQuery("DELETE FROM Partners WHERE ID = ?", 99)
+        End Try
+    End Sub
+End Class
