@@ -21,7 +21,7 @@ if ! command -v mono >/dev/null || ! command -v fastcgi-mono-server4 >/dev/null 
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq mono-complete mono-fastcgi-server4 nginx-light mariadb-server xvfb xauth >/dev/null
 fi
 sh stubs/database/start-db.sh
-dotnet build CyberCafe.sln -v q -nologo -clp:ErrorsOnly
+dotnet build CyberCafe.sln -v q -nologo -clp:"ErrorsOnly;NoSummary"
 
 stop
 rm -rf "$site" && mkdir -p "$site/bin/bg" "$site/Config" "$site/Mobile" "$site/Service" "$site/Desktop" "$run/logs"

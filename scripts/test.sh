@@ -4,7 +4,7 @@
 set -e
 cd "$(dirname "$0")/.."
 curl -sf -o /dev/null http://127.0.0.1:8080/Config.aspx || sh scripts/start.sh
-dotnet build tests/Tests.vbproj -v q -nologo -clp:ErrorsOnly
+dotnet build tests/Tests.vbproj -v q -nologo -clp:"ErrorsOnly;NoSummary"
 runner=$(find "${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48" -name xunit.console.exe)
 set +e
 MONO_IOMAP=all xvfb-run -a mono "$runner" tests/bin/Debug/CyberCafe.Tests.dll -noshadow -xml .run/results.xml

@@ -1,6 +1,6 @@
 <%@ Page Inherits="Config, CyberCafe.Root" AutoEventWireup="false" %>
 <html>
-<head><title>Config</title></head>
+<head><meta http-equiv="Content-Type" content="text/html; charset=utf-8" /><title>Config</title></head>
 <body>
     <form id="form1" runat="server">
         <p><asp:Label ID="lblSettings" runat="server" Text="LiteApp.config" /></p>

@@ -1,6 +1,6 @@
 <%@ Page Inherits="GetNumber, CyberCafe.Root" AutoEventWireup="false" %>
 <html>
-<head><title><%# Resources.Resource.msgOrderCode %></title></head>
+<head><meta http-equiv="Content-Type" content="text/html; charset=utf-8" /><title><%# Resources.Resource.msgOrderCode %></title></head>
 <body>
     <form id="form1" runat="server">
         <p><asp:Label ID="lblAlert" runat="server" Visible="false" /></p>

@@ -1,6 +1,6 @@
 <%@ Page Inherits="SystemSpy, CyberCafe.Root" AutoEventWireup="false" %>
 <html>
-<head><title>SystemSpy</title></head>
+<head><meta http-equiv="Content-Type" content="text/html; charset=utf-8" /><title>SystemSpy</title></head>
 <body>
     <form id="form1" runat="server">
         <div id="pnlSystemInfo" runat="server"></div>

@@ -1,6 +1,6 @@
 <%@ Page Inherits="_Default, CyberCafe.Mobile" AutoEventWireup="false" %>
 <html>
-<head><title><%# Resources.Resource.strMenu %></title></head>
+<head><meta http-equiv="Content-Type" content="text/html; charset=utf-8" /><title><%# Resources.Resource.strMenu %></title></head>
 <body>
     <form id="form1" runat="server">
         <p><span id="lblAlert" runat="server" visible="false"></span></p>

@@ -1,6 +1,6 @@
 <%@ Page Inherits="Sent, CyberCafe.Mobile" AutoEventWireup="false" %>
 <html>
-<head><title><%# Resources.Resource.msgOrederSendShort %></title></head>
+<head><meta http-equiv="Content-Type" content="text/html; charset=utf-8" /><title><%# Resources.Resource.msgOrederSendShort %></title></head>
 <body>
     <form id="form1" runat="server">
         <p><%# Resources.Resource.msgOrederSend %></p>

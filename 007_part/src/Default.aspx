@@ -1,6 +1,6 @@
 <%@ Page Inherits="_Default, CyberCafe.Desktop" AutoEventWireup="false" %>
 <html>
-<head id="Head1" runat="server"><title><%# Resources.Resource.strMenu %></title></head>
+<head id="Head1" runat="server"><meta http-equiv="Content-Type" content="text/html; charset=utf-8" /><title><%# Resources.Resource.strMenu %></title></head>
 <body>
     <form id="form1" runat="server">
         <asp:Literal ID="Literal" runat="server" Visible="false" />
