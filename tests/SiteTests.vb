@@ -15,6 +15,14 @@ Public Class RoutingTests
 End Class
 
 Public Class AdminPagesTests
+    ''' <summary>Opens an admin page from 127.0.0.2, which is neither PrintServerName nor PrintServerIP.</summary>
+    Private Shared Function RefusedFromAnotherAddress(ByVal page As String) As String
+        Dim stranger As New SiteClient() With {.LocalAddress = Net.IPAddress.Parse("127.0.0.2")}
+        stranger.Get(page)
+        Assert.Contains(Site.Bg("msgNotAuthorized"), stranger.Html)
+        Return stranger.Html
+    End Function
+
     <Fact>
     Public Sub GetNumberKeepsTheTrialCheck()
         Dim client As New SiteClient()
@@ -48,10 +56,7 @@ Public Class AdminPagesTests
 
     <Fact>
     Public Sub ConfigUploadsTheDatabaseSettingsFromThePrintServerOnly()
-        Dim stranger As New SiteClient() With {.LocalAddress = Net.IPAddress.Parse("127.0.0.2")}
-        stranger.Get("Config.aspx")
-        Assert.Contains(Site.Bg("msgNotAuthorized"), stranger.Html)
-        Assert.DoesNotContain("btnUpload", stranger.Html)
+        Assert.DoesNotContain("btnUpload", RefusedFromAnotherAddress("Config.aspx"))
 
         Dim settings As String = File.ReadAllText(Site.ConfigFile("LiteApp.config"))
         Dim client As New SiteClient()
@@ -69,9 +74,7 @@ Public Class AdminPagesTests
 
     <Fact>
     Public Sub SystemSpyShowsSettingsAndLoadsTodaysAndYesterdaysCodes()
-        Dim stranger As New SiteClient() With {.LocalAddress = Net.IPAddress.Parse("127.0.0.2")}
-        stranger.Get("SystemSpy.aspx")
-        Assert.Contains(Site.Bg("msgNotAuthorized"), stranger.Html)
+        RefusedFromAnotherAddress("SystemSpy.aspx")
 
         Dim today As Integer = Site.NewCode(1, 2)
         Dim yesterday As Integer = Site.NewCode(2, 1, Date.Now.AddDays(-1))
