@@ -5,6 +5,8 @@ Public Class NumberToTextTests
     <InlineData(1234.56, "Хиляда двеста тридесет и четири лева и 56 стотинки")>
     <InlineData(2000, "Две хиляди лева")>
     <InlineData(2, "Два лева")>
+    <InlineData(22, "Двадесет и два лева")>
+    <InlineData(102, "Сто и два лева")>
     <InlineData(1001, "Хиляда и един лева")>
     <InlineData(110, "Сто и десет лева")>
     <InlineData(0, "Нула лева")>
