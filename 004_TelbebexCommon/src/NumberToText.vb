@@ -755,7 +755,7 @@ Public Class NumberToText
         End If
 
         L0 = L0.Replace(Ones(2).Trim().Substring(0, 1).ToUpperInvariant() & Ones(2).Trim().Substring(1) & " " & Currency, OnesCount(2).Trim().Substring(0, 1).ToUpperInvariant() & OnesCount(2).Trim().Substring(1) & " " & Currency)
-        L0 = L0.Replace(Ones(2).Trim().Substring(0, 1) & Ones(2).Trim().Substring(1) & " " & Currency, OnesCount(2).Trim().Substring(0, 1) & OnesCount(2).Trim().Substring(1) & " " & Currency)
+        L0 = L0.Replace(Ones(2).Trim().Substring(0, 1) & Ones(2).Trim().Substring(1) & " " & Currency, OnesCount(2).Trim() & " " & Currency)
 
 
         Return L0
