@@ -55,7 +55,7 @@ Public Class SiteClient
                 sb.Append("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
             Next
             sb.Append("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""" & fileName & """" & vbCrLf)
-            sb.Append("Content-Type: application/octet-stream" & vbCrLf & vbCrLf & fileText & vbCrLf & "--" & boundary & "--" & vbCrLf)
+            sb.Append("Content-Type: application/xml" & vbCrLf & vbCrLf & fileText & vbCrLf & "--" & boundary & "--" & vbCrLf)
             req.ContentType = "multipart/form-data; boundary=" & boundary
             body = Encoding.UTF8.GetBytes(sb.ToString())
         End If

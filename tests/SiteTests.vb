@@ -100,6 +100,12 @@ Public Class AdminPagesTests
         Dim spy As New SiteClient()
         spy.Get("SystemSpy.aspx")
         Try
+            Dim replayed As New SiteClient()
+            replayed.Get("SystemSpy.aspx")
+            replayed.LocalAddress = Net.IPAddress.Parse("127.0.0.2")
+            replayed.Click("btnSave", New Dictionary(Of String, String) From {{"cmbLanguage", "en-US"}})
+            Assert.Contains(Site.Bg("msgNotAuthorized"), replayed.Html)
+            Assert.Equal("culture=bg-BG", File.ReadAllText(Site.ConfigFile("CyberCafe.config")))
             spy.Click("btnSave", New Dictionary(Of String, String) From {{"cmbLanguage", "en-US"}})
             Assert.Contains(Site.Bg("msgSettingsSuccess"), spy.Html)
             Assert.Equal("culture=en-US", File.ReadAllText(Site.ConfigFile("CyberCafe.config")))

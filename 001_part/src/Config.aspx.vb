@@ -10,7 +10,7 @@ Partial Public Class Config
         If upl.HasFile Then
             Dim fileName As String _
             = upl.PostedFile.FileName.Substring(upl.PostedFile.FileName.LastIndexOf("\") + 1)
-            If fileName.ToLower <> "liteapp.config" And _
+            If fileName.ToLower <> "liteapp.config" Or _
                upl.PostedFile.ContentType <> "application/xml" Then
                 lblAlert.Text = Resources.Resource.msgInvalidFile
             Else

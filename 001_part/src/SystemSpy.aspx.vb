@@ -56,6 +56,10 @@ Partial Public Class SystemSpy
 
 #Region "Page Event Handlers"
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        If Request.UserHostAddress <> ConfigurationManager.AppSettings("PrintServerIP") Then
+            Response.Write("<center>" & Resources.Resource.msgNotAuthorized & "</center>")
+            Response.End()
+        End If
         If Not IsPostBack Then
             cmbLanguage.SelectedValue = TryCast(Cache("Culture"), String)
         End If
