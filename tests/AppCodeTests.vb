@@ -39,6 +39,12 @@ Public Class CommonCodeTests
         Dim entry As Common.reservationEntry = Common.GetReservation(code, True)
         Assert.Equal(New Integer() {2, 1, 1}, New Integer() {entry.TableID, entry.PartnerID, entry.OperatorID})
         Assert.False(entry.Active)
+
+        For taken As Integer = 10000 To 99998
+            Common.AllReservations(taken) = entry
+        Next
+        Common.AllReservations.Remove(code)
+        Assert.Equal(code, Common.GetCode(2, 1, operatorID))
     End Sub
 
     <Fact>
@@ -132,11 +138,17 @@ Public Class CommonOrderTests
         db.ExecuteNonQuery("DELETE FROM Operations WHERE ObjectID = ?", 101)
         Dim lastID As Object = db.ExecuteScalar("SELECT MAX(ID) FROM Operations")
         Dim entry As New Common.reservationEntry With {.TableID = 101, .PartnerID = 2, .OperatorID = 1}
-        Assert.True(co.AddLightOrder(db, Basket(2), entry))
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("bg-BG")
+        Try
+            Assert.True(co.AddLightOrder(db, Basket(2.5), entry))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
         Assert.Equal("PrintServer-127.0.0.1:PU" & ChrW(1) & "2" & ChrW(1) & "101" & ChrW(1) & "1" & ChrW(1) & If(IsDBNull(lastID), "1", CStr(lastID)) & ChrW(1),
                      db.ExecuteScalar("SELECT Message FROM InternalLog ORDER BY ID DESC"))
         Dim row As DataRow = db.ExecuteDataset("SELECT GoodID, Qtty, Lot, Date FROM Operations WHERE OperType = 33 AND ObjectID = ?", 101).Tables(0).Rows(0)
-        Assert.Equal(New Object() {4, 2.0, "2", Date.Today}, row.ItemArray)
+        Assert.Equal(New Object() {4, 2.5, "2", Date.Today}, row.ItemArray)
     End Sub
 
     <Fact>

@@ -135,6 +135,9 @@ Public Class DesktopOrderTests
         Assert.Contains("<span id=""lblGroup"">Drinks</span>", guest.Html)
         Assert.Contains(">Cola</td>", guest.Html)
         Assert.DoesNotContain(">Espresso</td>", guest.Html)
+        guest.Get("Desktop/Default.aspx?gid=9999")
+        Assert.Equal(200, guest.Status)
+        Assert.Contains("<span id=""lblGroup""></span>", guest.Html)
     End Sub
 
     <Fact>
@@ -206,6 +209,10 @@ Public Class ServiceModeTests
             Assert.Contains("alert('" & Site.Bg("msgInvalidPass") & "')", waiter.Html)
             waiter.Click("btnLogin", New Dictionary(Of String, String) From {{"tbPassword", "1234"}})
             Assert.Contains("<span id=""lblOperatorName"">Waiter</span>", waiter.Html)
+
+            waiter.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "cmbRegions"}, {"cmbRegions", "201-300"}})
+            waiter.Click("btnOrder", New Dictionary(Of String, String) From {{waiter.QttyList(3), "2"}})
+            Assert.Contains("alert('" & Site.Bg("msgProblemSend") & "')", waiter.Html)
 
             waiter.Post(New Dictionary(Of String, String) From {{"__EVENTTARGET", "cmbRegions"}, {"cmbRegions", "101-200"}})
             Assert.Contains("<option value=""101"">Table 101</option>", waiter.Html)

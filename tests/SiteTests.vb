@@ -49,8 +49,8 @@ Public Class AdminPagesTests
         Dim log As String = Site.ConfigFile("error.log")
         Dim before As Long = If(File.Exists(log), New FileInfo(log).Length, 0)
         Dim client As New SiteClient()
-        client.Get("Desktop/Default.aspx?gid=9999")
-        Assert.Equal(500, client.Status)
+        client.Get("Nowhere.aspx")
+        Assert.Equal(404, client.Status)
         Assert.True(New FileInfo(log).Length > before)
     End Sub
 
@@ -100,12 +100,13 @@ Public Class AdminPagesTests
         Dim spy As New SiteClient()
         spy.Get("SystemSpy.aspx")
         Try
+            Dim before As String = File.ReadAllText(Site.ConfigFile("CyberCafe.config"))
             Dim replayed As New SiteClient()
             replayed.Get("SystemSpy.aspx")
             replayed.LocalAddress = Net.IPAddress.Parse("127.0.0.2")
             replayed.Click("btnSave", New Dictionary(Of String, String) From {{"cmbLanguage", "en-US"}})
             Assert.Contains(Site.Bg("msgNotAuthorized"), replayed.Html)
-            Assert.Equal("culture=bg-BG", File.ReadAllText(Site.ConfigFile("CyberCafe.config")))
+            Assert.Equal(before, File.ReadAllText(Site.ConfigFile("CyberCafe.config")))
             spy.Click("btnSave", New Dictionary(Of String, String) From {{"cmbLanguage", "en-US"}})
             Assert.Contains(Site.Bg("msgSettingsSuccess"), spy.Html)
             Assert.Equal("culture=en-US", File.ReadAllText(Site.ConfigFile("CyberCafe.config")))

@@ -186,7 +186,9 @@ Public Class Common
                 res.Expire = DateTime.Now.AddHours(ExpireTime)
                 res.Pending = DateTime.Now.AddMinutes(PendingTime)
                 res.Active = True
-                reservations(code) = res
+                SyncLock (reservations)
+                    reservations(code) = res
+                End SyncLock
             End If
         End If
         Return res
@@ -298,7 +300,7 @@ Public Class Common
 
             Dim item As OrderData = DirectCast(orderEntry.Value, OrderData)
 
-            sql = String.Format("INSERT INTO Operations (OperType, Acct, GoodID, PartnerID, ObjectID, OperatorID, Qtty, Sign, PriceIn, PriceOut, VATIn, VATOut, Discount, CurrencyID, Date, LotID, SrcDocID, UserID, UserRealTime, Lot, Note) VALUES (33,0, " & item.GoodID & " ," & resEntry.PartnerID & "," & resEntry.TableID & "," & resEntry.OperatorID & "," & item.Qtty & ",0, 0, 0, 0, 0, 0, 1, CAST(FLOOR(CAST(GETDATE() AS FLOAT)) AS DATETIME), 1, 0, " & resEntry.OperatorID & " , GETDATE(),  '" & myPriceGroup & "', '')")
+            sql = String.Format("INSERT INTO Operations (OperType, Acct, GoodID, PartnerID, ObjectID, OperatorID, Qtty, Sign, PriceIn, PriceOut, VATIn, VATOut, Discount, CurrencyID, Date, LotID, SrcDocID, UserID, UserRealTime, Lot, Note) VALUES (33,0, " & item.GoodID & " ," & resEntry.PartnerID & "," & resEntry.TableID & "," & resEntry.OperatorID & "," & item.Qtty.ToString(Globalization.CultureInfo.InvariantCulture) & ",0, 0, 0, 0, 0, 0, 1, CAST(FLOOR(CAST(GETDATE() AS FLOAT)) AS DATETIME), 1, 0, " & resEntry.OperatorID & " , GETDATE(),  '" & myPriceGroup & "', '')")
 
             Try
                 db.ExecuteNonQuery(sql)
@@ -428,6 +430,7 @@ Public Class Common
             End If
             Return True
         Catch ex As Exception
+            LogError(ex)
             Return False
         End Try
     End Function
@@ -443,6 +446,7 @@ Public Class Common
         LoadDatabase(db)
         Do While True
             Try
+                If db Is Nothing Then LoadDatabase(db)
                 ds = db.ExecuteDataset("SELECT ObjectID, PartnerID FROM Operations WHERE OperType = 33")
                 SyncLock (reservations)
                     For Each deRes As DictionaryEntry In reservations
@@ -457,7 +461,7 @@ Public Class Common
                     Next
                 End SyncLock
             Catch ex As Exception
-                Exit Do
+                LogError(ex)
             End Try
 
             keysToRemove.Clear()
@@ -478,6 +482,10 @@ Public Class Common
         rsv.OperatorID = OperatorID
         rsv.Active = False
         SyncLock (reservations)
+            Do While reservations.Contains(Code)
+                rng.GetBytes(randomBytes)
+                Code = 10000 + CInt(BitConverter.ToUInt32(randomBytes, 0) Mod 89999UI)
+            Loop
             reservations.Add(Code, rsv)
         End SyncLock
         Return Code

@@ -310,6 +310,10 @@ Public Class _Default
         Dim setting As Common.reservationEntry
         setting.OperatorID = Session("OperatorID")
         setting.PartnerID = 1
+        If cmbTable.SelectedValue = "" Then
+            MessageBox(Resources.Resource.msgProblemSend)
+            Return
+        End If
         setting.TableID = CType(cmbTable.SelectedValue, Integer)
 
         If objCommon.AddLightOrder(m_dbApplication, orders, setting) Then

@@ -290,7 +290,7 @@ Public Class _Default
             Next
             shortcutMenu.Rows(shortcutMenu.Rows.Count - 1).Cells(0).Attributes.Add("class", "menu_bottom")
             groupDS.Tables(0).DefaultView.RowFilter = " ID = " & groupID
-            lblGroup.Text = Server.HtmlEncode(CStr(groupDS.Tables(0).DefaultView.Item(0).Item("Name")))
+            If groupDS.Tables(0).DefaultView.Count > 0 Then lblGroup.Text = Server.HtmlEncode(CStr(groupDS.Tables(0).DefaultView.Item(0).Item("Name")))
         End If
 
         LoadGoods(groupID)
