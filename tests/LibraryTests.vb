@@ -15,11 +15,12 @@ Public Class NumberToTextTests
     End Sub
 
     <Theory>
-    <InlineData(CommonModule.TCountry.Russia, "Двадцать один рубль 50 копеек")>
-    <InlineData(CommonModule.TCountry.Kenya, "Twenty one kenyan shillings 50 cents")>
-    <InlineData(CommonModule.TCountry.Malta, "Twenty one euros 50 cents")>
-    Public Sub OtherCountriesUseTheirCurrency(ByVal country As CommonModule.TCountry, ByVal expected As String)
+    <InlineData(CommonModule.TCountry.Russia, "Двадцать один рубль 50 копеек", "Минус один рубль ровно")>
+    <InlineData(CommonModule.TCountry.Kenya, "Twenty one kenyan shillings 50 cents", "Minus one kenyan shilling only")>
+    <InlineData(CommonModule.TCountry.Malta, "Twenty one euros 50 cents", "Minus one euro only")>
+    Public Sub OtherCountriesUseTheirCurrency(ByVal country As CommonModule.TCountry, ByVal expected As String, ByVal minusOne As String)
         Assert.Equal(expected, NumberToText.Convert(21.5, CommonModule.TLanguage.English, country))
+        Assert.Equal(minusOne, NumberToText.Convert(-1, CommonModule.TLanguage.English, country))
     End Sub
 
     <Fact>
@@ -39,8 +40,11 @@ Public Class CalcStringTests
     End Sub
 
     <Fact>
-    Public Sub UnopenedParenthesisOrEmptyGivesZero()
+    Public Sub UnmatchedParenthesisOrEmptyGivesZero()
         Assert.Equal(0.0, CalcString(")1+(2"))
+        Dim unclosed As Threading.Tasks.Task(Of Double) = Threading.Tasks.Task.Run(Function() CalcString("(2+3"))
+        Assert.True(unclosed.Wait(5000))
+        Assert.Equal(0.0, unclosed.Result)
         Assert.Equal(0.0, CalcString(""))
     End Sub
 End Class
@@ -54,9 +58,9 @@ Public Class SqlTextTests
     End Sub
 
     <Fact>
-    Public Sub ReplaceSqlReplacesTheLastClauseOnly()
+    Public Sub ReplaceSqlReplacesOneClauseAndKeepsTheTail()
         Assert.Equal("SELECT a FROM t WHERE y=2 ", ReplaceSQL("select a from t where x=1", "where", "y=2"))
-        Assert.Equal("", ReplaceSQL("select a from t where x=1 order by a", "where", "y=2"))
+        Assert.Equal("SELECT a FROM t WHERE y=2 ORDER BY a", ReplaceSQL("select a from t where x=1 order by a", "where", "y=2"))
         Assert.Equal("", ReplaceSQL("select a from t", "where", "y=2"))
         Assert.Equal("", ReplaceSQL("", "where", "y=2"))
     End Sub
@@ -225,6 +229,19 @@ Public Class WinFormsTests
         Assert.Equal("tag", text.Tag)
         Assert.True(check.Checked)
         Assert.Equal(2, combo.SelectedIndex)
+
+        File.WriteAllText(Path.Combine(Serialization.SerializationFolder, "7", "form.bin"), "damaged")
+        Serialization.Restore("form.bin", text, check, combo)
+        Assert.Equal("saved", text.Text)
+
+        Using maximized As New Form() With {.WindowState = FormWindowState.Maximized},
+              following As New Form() With {.StartPosition = FormStartPosition.Manual, .Size = New Size(300, 200), .Location = New Point(10, 20)}
+            Serialization.Save("form.bin", maximized, following)
+            following.Size = New Size(250, 150) : following.Location = New Point(0, 0)
+            Serialization.Restore("form.bin", maximized, following)
+            Assert.Equal(New Size(300, 200), following.Size)
+            Assert.Equal(New Point(10, 20), following.Location)
+        End Using
 
         Assert.True(Serialization.Delete(7))
         Assert.Empty(Directory.GetFiles(Path.Combine(Serialization.SerializationFolder, "7")))

@@ -828,6 +828,8 @@ Public Module CommonModule
             SendData = Encoding.ASCII.GetString(Buffer)
         Catch ex As Exception
             WriteError(ex, "CommonModule.SendMailViaPublicServer")
+        Finally
+            If loSocket IsNot Nothing Then loSocket.Close()
         End Try
 
     End Sub
@@ -971,12 +973,10 @@ Public Module CommonModule
         If Flag Then
             If Not (Cursor.Current Is Cursors.WaitCursor) Then
                 Cursor.Current = Cursors.WaitCursor
-                Cursor.Current.Dispose()
             End If
         Else
             If Not (Cursor.Current Is Cursors.Arrow) Then
                 Cursor.Current = Cursors.Arrow
-                Cursor.Current.Dispose()
             End If
         End If
     End Sub
@@ -1072,9 +1072,10 @@ Public Module CommonModule
             Next
             result.PrimaryKey = Nothing
         Catch exeptEnd As Exception
-            ' Any failure ends grouping silently. The rows grouped so far are returned, and they
-            ' still carry the temporary key.
-            System.Diagnostics.Debug.Write("")
+            ' Any failure ends grouping. It is logged, and the rows grouped so far are returned
+            ' without the temporary key.
+            WriteError(exeptEnd, "CommonModule.GetGroupedTable")
+            result.PrimaryKey = Nothing
         End Try
 
         Return result
@@ -1128,7 +1129,7 @@ Public Module CommonModule
                     Case 0
                         Return OSVersion.Windows95
                     Case 10
-                        If os.Version.Revision.ToString() = "2222A" Then
+                        If os.Version.Build = 2222 Then
                             Return OSVersion.Windows98SE
                         Else
                             Return OSVersion.Windows98
@@ -1263,10 +1264,9 @@ Public Module CommonModule
     End Function
 
     ''' <summary>
-    ''' Replaces the body of one clause, which must be the last clause present in SQL. Returns an
-    ''' empty string when SQL or Clause is empty, when Clause is not found, or when any clause that
-    ''' follows it in Clauses appears in SQL. Example: ("select a from t where x=1", "where", "y=2")
-    ''' gives "SELECT a FROM t WHERE y=2 ".
+    ''' Replaces the body of one clause and keeps the clauses that follow it in Clauses. Returns an
+    ''' empty string when SQL or Clause is empty or when Clause is not found. Example: ("select a
+    ''' from t where x=1 order by a", "where", "y=2") gives "SELECT a FROM t WHERE y=2 ORDER BY a".
     ''' </summary>
     Public Function ReplaceSQL(ByVal SQL As String, ByVal Clause As String, ByVal ReplStr As String) As String
         'Array for commmand order 
@@ -1299,12 +1299,12 @@ Public Module CommonModule
         If ReplStr <> "" Then p2 = p2 + Clause.Length
 
         i = SQL.Length
-        ' Any later clause found in SQL ends the call with an empty result. When none is found, i
-        ' stays at SQL.Length and the tail msSql below is empty.
+        ' The first later clause found in SQL starts the tail msSql below, which is kept. When none
+        ' is found, i stays at SQL.Length and the tail is empty.
         For l = (l + 1) To (Clauses.Length - 1)
             i = SQL.IndexOf(Clauses(l))
             If i < 0 Then i = SQL.Length
-            If i <> SQL.Length Then Return ""
+            If i <> SQL.Length Then Exit For
         Next
 
         If i <= p2 Then Return ""
@@ -1379,7 +1379,7 @@ Public Module CommonModule
         Dim msg As String = ""
 
         msg = msg + "User OS Version: " + GetOSVersion.ToString + vbNewLine
-        msg = msg + "Date & Time: " + Format(Now, "dd.MM.yyyy hh:mm:ss") + vbNewLine
+        msg = msg + "Date & Time: " + Format(Now, "dd.MM.yyyy HH:mm:ss") + vbNewLine
         msg = msg + "Build version: " + AssInfo + vbNewLine
         msg = msg + "Module name: " + Ex.TargetSite.ReflectedType.Module.Name + vbNewLine
         msg = msg + "Method name: " + Method + vbNewLine
@@ -1623,7 +1623,8 @@ Public Module CommonModule
     '*** Created on:      05.04.2008
     Public Function CalcString(ByVal expr As String) As Double
         ' Evaluates arithmetic with + - * / ^ and postfix !, resolving parentheses innermost
-        ' first. Example: "2+3*4" gives 14. A ")" with no "(" before it returns 0.
+        ' first. Example: "2+3*4" gives 14. A ")" with no "(" before it, or a "(" never closed,
+        ' returns 0.
         Dim i, j, k As Double
         Dim [Char] As String
 
@@ -1651,6 +1652,8 @@ Public Module CommonModule
                     k = 0
                     i = 0
                     j = 0
+                ElseIf [Char] = "" Then
+                    Exit Function
                 End If
                 j = j + 1
             Loop

@@ -322,9 +322,9 @@ Public Class NumberToText
         i = CInt(fraction * 100) + kopys
 
         ' Rounding can reach 100 cents: 4.999 gives 99.9, rounded to 100. The excess is carried
-        ' into the whole part so the result reads 5 with no cents.
+        ' into the whole part, away from zero, so the result reads 5 (or minus 5) with no cents.
         If i >= 100 Then
-            rub = rub + 1
+            rub = rub + Math.Sign(Frac)
             i = i - 100
         End If
 
@@ -335,21 +335,22 @@ Public Class NumberToText
 
         ' English takes the plural for anything above one. Without this, 21 would pick form 1 and
         ' read "twenty one euro". Zero still reaches the else branch and gets form 3.
-        If ((m_Language = Conv_Language.English) And (rub > 1)) Then
+        If ((m_Language = Conv_Language.English) And (Math.Abs(rub) > 1)) Then
             add = 3
         Else
-            add = ExtractLastDigit(rub)
+            add = ExtractLastDigit(Math.Abs(rub))
             ' Maps to the form number of GetCurrencyInWord: 1 stays 1, 2 to 4 give 2, and
             ' everything else, including 0 and 11 to 19, gives 3.
             add = CInt(IIf(add = 1, add, IIf(add > 1 And add < 5, 2, 3)))
         End If
-        kropeikiSring = kropeikiSring & " " & numer(add - 1).Replace("  ", " ")
+        kropeikiSring = (kropeikiSring & " " & numer(add - 1)).Replace("  ", " ")
 
 
         'ADD KOPEK IN THE TEXT
         If i > 0 Then
             add = ExtractLastDigit(i)
             add = CInt(IIf(add = 1, add, IIf(add > 1 And add < 5, 2, 3)))
+            If ((m_Language = Conv_Language.English) And (i > 1)) Then add = 3
             ' Cents in words use the feminine for kopecks and the masculine otherwise. LCase
             ' undoes the capital letter that Russian_num2str puts first.
             If m_OddMoneyInWords Then
@@ -411,7 +412,7 @@ Public Class NumberToText
         strInt6 = ""
         strOut = ""
 
-        strNumber = Fix(inNumber)
+        strNumber = Math.Abs(Fix(inNumber))
         ' Left-pads to 15 digits so the five Mid calls below always find their group: 1234 becomes
         ' 000000000001234, giving val2 = 1 and val1 = 234.
         strNumber = New String("0", prec - Len(strNumber)) & strNumber
@@ -425,7 +426,7 @@ Public Class NumberToText
 
 
         'CONVERT NEGATIVE VALS
-        Minus = IIf(inNumber < 0, GreateUnitsInWords(m_Language, 0), "").ToString
+        Minus = IIf(inNumber < 0, GreateUnitsInWords(m_Language, 0) & " ", "").ToString
 
         'Create the strings
         strInt2 = GreateUnitsInWords(m_Language, 1)
@@ -494,10 +495,10 @@ Public Class NumberToText
         End If
 
         'Compile the result
-        strOut = strInt6 & strInt5 & strInt4 & strInt3 & strInt2
+        strOut = Minus & strInt6 & strInt5 & strInt4 & strInt3 & strInt2
 
         'Uppercase the first letter
-        strOut = Minus & UCase(Left(strOut, 1)) & Mid(strOut, 2)
+        strOut = UCase(Left(strOut, 1)) & Mid(strOut, 2)
 
 
         Return strOut
@@ -650,6 +651,7 @@ Public Class NumberToText
         Dim valueCents As Byte = System.Convert.ToByte(Format(Decimal.ToDouble(System.Convert.ToDecimal(Number) - Decimal.Floor(System.Convert.ToDecimal(Number))) * 100, "00"))
         'INTEGER PART OF VALUE
         Dim Position As Double = Decimal.ToDouble(Decimal.Truncate(System.Convert.ToDecimal(Number)))
+        If valueCents = 100 Then valueCents = 0 : Position = Position + 1
         L1 = Position.ToString
         If L1.Length > MAX_DIGITS Then
             Throw New ArgumentException

@@ -275,10 +275,11 @@ Public Class Serialization
                 Directory.CreateDirectory(strCurrentFolder & "\" & strIndx)
             End If
 
-            Dim CFile As Stream = File.Create(strCurrentFolder & "\" & strIndx & "\" & strFile)
-            Dim s As New BinaryFormatter
-            s.Serialize(CFile, funcCfg)
-            CFile.Close()
+            Using CFile As Stream = File.Create(strCurrentFolder & "\" & strIndx & "\" & strFile)
+                Dim s As New BinaryFormatter
+                s.Serialize(CFile, funcCfg)
+                CFile.Close()
+            End Using
         Catch ex As Exception
             WriteError(ex, "CommonClasses.Serialization.Save")
 
@@ -332,15 +333,17 @@ Public Class Serialization
             If File.Exists(Serialization.SerializationFolder & "\" & CurrentIndex & "\" & strFile) Then
 
                 ' Read serialized objects.
-                Dim CFile As Stream = File.OpenRead(Serialization.SerializationFolder & "\" & CurrentIndex & "\" & strFile)
-                Dim s As New BinaryFormatter
-                funcCfg = DirectCast(s.Deserialize(CFile), clsConfig)
-                CFile.Close()
+                Using CFile As Stream = File.OpenRead(Serialization.SerializationFolder & "\" & CurrentIndex & "\" & strFile)
+                    Dim s As New BinaryFormatter
+                    funcCfg = DirectCast(s.Deserialize(CFile), clsConfig)
+                    CFile.Close()
+                End Using
             Else
                 Return
             End If
         Catch ex As Exception
             WriteError(ex, "CommonClasses.Serialization.Restore")
+            Return
         End Try
 
 
@@ -370,6 +373,8 @@ Public Class Serialization
                     If funcCfg.arrInt(n) = FormWindowState.Maximized Then
                         arrCtrl.WindowState = funcCfg.arrInt(n)
                         flgMax = False
+                        p += 1
+                        k += 1
                     Else
                         arrCtrl.Size = funcCfg.arrSze(p)
                         p += 1
