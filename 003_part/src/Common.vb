@@ -473,8 +473,6 @@ Public Class Common
         Dim randomBytes(3) As Byte
         Dim Code As Integer
         Dim rsv As New reservationEntry
-        rng.GetBytes(randomBytes)
-        Code = 10000 + CInt(BitConverter.ToUInt32(randomBytes, 0) Mod 89999UI)
         rsv.Expire = DateTime.Now.AddHours(ExpireTime)
         rsv.Pending = DateTime.Now
         rsv.TableID = TableID
@@ -482,10 +480,10 @@ Public Class Common
         rsv.OperatorID = OperatorID
         rsv.Active = False
         SyncLock (reservations)
-            Do While reservations.Contains(Code)
+            Do
                 rng.GetBytes(randomBytes)
                 Code = 10000 + CInt(BitConverter.ToUInt32(randomBytes, 0) Mod 89999UI)
-            Loop
+            Loop While reservations.Contains(Code)
             reservations.Add(Code, rsv)
         End SyncLock
         Return Code
