@@ -14,10 +14,9 @@ Public Class GetNumber
    ''' Encrypts the typed password and looks up the matching user ID; btnNew_Click treats 0 as no
    ''' match.
    ''' </summary>
-   Private Function GetOperator() As String
-      Dim intUser As Integer = CInt(m_dbApplication.ExecuteScalar("SELECT ID FROM Users WHERE Password = ? ", _
-                                                                   Crypto.EncryptText(tbPassword.Text)))
-      Return CStr(intUser)
+   Private Function GetOperator() As Integer
+      Return CInt(m_dbApplication.ExecuteScalar("SELECT ID FROM Users WHERE Password = ? ", _
+                                                Crypto.EncryptText(tbPassword.Text)))
    End Function
 
    ''' <summary>
@@ -141,7 +140,7 @@ Public Class GetNumber
    End Sub
 
    Protected Sub btnNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNew.Click
-      Dim intOperator As Integer = CInt(GetOperator())
+      Dim intOperator As Integer = GetOperator()
 
       ' Check operator
       If (intOperator = 0) Then
@@ -154,7 +153,7 @@ Public Class GetNumber
       End If
 
       ' Generate Code
-      Dim strCode As String = String.Empty
+      Dim strMessage As String = String.Empty
       Dim sql As String = "INSERT INTO InternalLog (Message) VALUES (?) "
       Dim strPrintServerIP As String = System.Configuration.ConfigurationManager.AppSettings("PrintServerIP").Trim
       Dim strPrintServerName As String = System.Configuration.ConfigurationManager.AppSettings("PrintServerName").Trim
@@ -173,8 +172,8 @@ Public Class GetNumber
       ' Insert code to database
       If strPrintServerName <> "" Then
          ' Fields are separated by Chr(1). This step is skipped when PrintServerName is empty.
-         strCode = "PrintServer-" & strPrintServerName + ":WN" & Chr(1) & Resources.Resource.msgElectronicContract & Chr(1) & Resources.Resource.strFrom & cmbTables.SelectedItem.Text & Chr(1) & Resources.Resource.msgOrederForCode & lblCode.Text & Chr(1)
-         m_dbApplication.ExecuteNonQuery(sql, New Object() {strCode})
+         strMessage = "PrintServer-" & strPrintServerName + ":WN" & Chr(1) & Resources.Resource.msgElectronicContract & Chr(1) & Resources.Resource.strFrom & cmbTables.SelectedItem.Text & Chr(1) & Resources.Resource.msgOrederForCode & lblCode.Text & Chr(1)
+         m_dbApplication.ExecuteNonQuery(sql, New Object() {strMessage})
       End If
 
       ' In order to track daily sold quantity 

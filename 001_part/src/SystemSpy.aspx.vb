@@ -17,10 +17,7 @@ Partial Public Class SystemSpy
         Dim db As Database = Nothing
         Common.LoadDatabase(db)
 
-        Dim tableName As String = _
-        CStr(db.ExecuteScalar("SELECT Name FROM Objects WHERE ID = " & CStr(tableID)))
-
-        Return tableName
+        Return CStr(db.ExecuteScalar("SELECT Name FROM Objects WHERE ID = " & tableID))
     End Function
 #End Region
 
@@ -67,12 +64,12 @@ Partial Public Class SystemSpy
 
     Protected Sub Page_Prerender(ByVal sender As Object, ByVal e As System.EventArgs) _
             Handles Me.PreRender
-        Dim tableNames As New Hashtable
-        tableNames.Add(0, "MSAccess")
-        tableNames.Add(1, "MSSQL Server")
-        tableNames.Add(2, "MySql")
-        tableNames.Add(3, "MSDE")
-        tableNames.Add(4, "Oracle")
+        Dim dbTypeNames As New Hashtable
+        dbTypeNames.Add(0, "MSAccess")
+        dbTypeNames.Add(1, "MSSQL Server")
+        dbTypeNames.Add(2, "MySql")
+        dbTypeNames.Add(3, "MSDE")
+        dbTypeNames.Add(4, "Oracle")
 
         Dim sb As New StringBuilder
         Dim sbOrderCodes As New StringBuilder
@@ -86,7 +83,7 @@ Partial Public Class SystemSpy
             sb.Append("<fieldset>")
             sb.Append(Resources.Resource.strServer & " " & Common.dbServerName & "<br />")
             sb.Append(Resources.Resource.strUser & " " & Common.dbUserName & "<br />")
-            sb.Append(Resources.Resource.strDBtype & " " & tableNames(CInt(Common.dbType)) & "<br />")
+            sb.Append(Resources.Resource.strDBtype & " " & dbTypeNames(CInt(Common.dbType)) & "<br />")
             sb.Append(Resources.Resource.strDBname & " " & Common.dbName & "<br />")
             sb.Append(Resources.Resource.strRoot & " " & Common.appPath & "<br />")
             sb.Append(Resources.Resource.strCodeQtty & " " & reserves.Count & "<br />")

@@ -12,11 +12,11 @@ Public Class global_asax
         threadCleanExpiredCodes.Start()
 
         '--- Cultima configuracion
-        Dim file1 As System.IO.StreamReader = New System.IO.StreamReader(Me.Server.MapPath("~/Config/CyberCafe.config"))
+        Dim reader As System.IO.StreamReader = New System.IO.StreamReader(Me.Server.MapPath("~/Config/CyberCafe.config"))
         Dim line As String
         ' Only the first line is read. It holds the culture as culture=name.
-        line = file1.ReadLine() '--- Cultura
-        file1.Close()
+        line = reader.ReadLine() '--- Cultura
+        reader.Close()
 
         ' Replace strips every occurrence of culture=, not only a leading one. An empty file makes
         ' line Nothing, and this throws.

@@ -197,7 +197,7 @@ Public Class Common
     Public Shared Sub InitDatabase()
         Dim strRead As String = ""
         Dim str As String
-        Dim cfgFileName As String = (appPath & "\Config\LiteApp.config")
+        Dim cfgFileName As String = appPath & "\Config\LiteApp.config"
 
         If Not File.Exists(cfgFileName) Then
             Exit Sub
@@ -293,7 +293,7 @@ Public Class Common
         If lastIDObj Is DBNull.Value Then
             lastID = 1
         Else
-            lastID = CLng(CStr(lastIDObj))
+            lastID = CLng(lastIDObj)
         End If
 
         For Each orderEntry As DictionaryEntry In orders
@@ -505,7 +505,7 @@ Public Class Common
             reservations.Clear()
             Do While sr.EndOfStream = False
                 line = sr.ReadLine().Split(New Char() {" "c})
-                If String.Compare(DateTime.Now.ToString(("dd.MM.yyyy")), line(0), True) = 0 Or String.Compare(DateTime.Now.Subtract(expiration).ToString(("dd.MM.yyyy")), line(0), True) = 0 Then
+                If String.Compare(DateTime.Now.ToString("dd.MM.yyyy"), line(0), True) = 0 Or String.Compare(DateTime.Now.Subtract(expiration).ToString("dd.MM.yyyy"), line(0), True) = 0 Then
                     If Not reservations.Contains(CInt(line(1))) Then
                         entry = New reservationEntry()
                         entry.TableID = CInt(line(2))

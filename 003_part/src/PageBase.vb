@@ -8,9 +8,7 @@ Public Class PageBase
     Inherits System.Web.UI.Page
 
     Protected Overrides Sub InitializeCulture()
-        Dim culture As String = "bg-BG"
-
-        culture = TryCast(Cache("Culture"), String)
+        Dim culture As String = TryCast(Cache("Culture"), String)
         If culture Is Nothing Then culture = "bg-BG"
         Dim myClone As CultureInfo = New CultureInfo(culture)
         myClone.NumberFormat.NumberDecimalSeparator = System.Threading.Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator
