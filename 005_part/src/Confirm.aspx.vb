@@ -21,25 +21,25 @@ Partial Public Class Confirm
 
             Dim row As New HtmlTableRow
             Dim td As New HtmlTableCell
-            Dim simple As OrderData = DirectCast(pair.Value, OrderData)
+            Dim item As OrderData = DirectCast(pair.Value, OrderData)
 
             'name
-            td.InnerText = simple.Name
+            td.InnerText = item.Name
             row.Cells.Add(td)
 
             'price
             td = New HtmlTableCell
-            td.InnerText = Format(simple.Price, "0.00")
+            td.InnerText = Format(item.Price, "0.00")
             td.Align = "right"
             row.Cells.Add(td)
 
             ' The price cell shows the unit price; the total adds price times quantity, e.g. 2.50
             ' x 3 = 7.50.
-            total += simple.Price * simple.Qtty
+            total += item.Price * item.Qtty
 
             'quantity
             td = New HtmlTableCell
-            td.InnerText = simple.Qtty
+            td.InnerText = item.Qtty
             td.Align = "right"
             row.Cells.Add(td)
 

@@ -36,7 +36,6 @@ Partial Class _Default
     ''' </summary>
     Private Sub LoadGoods(ByVal headerRow As HtmlTableRow)
         Dim cmb As DropDownList
-        Dim co As New Common()
         Dim hid As HiddenField
         Dim price As Double
         Dim drv As DataRowView
@@ -84,10 +83,10 @@ Partial Class _Default
 
                 If (Not m_orders Is Nothing) Then
                     If (m_orders.Contains(drv.Item("ID"))) Then
-                        Dim tmp As OrderData=CType(m_orders.Item(drv.Item("ID")), OrderData)
+                        Dim ordered As OrderData=CType(m_orders.Item(drv.Item("ID")), OrderData)
 
                         ' Preselects the quantity already held in the session order for this good.
-                        cmb.SelectedValue = tmp.Qtty
+                        cmb.SelectedValue = ordered.Qtty
                     End If
                 End If
 
@@ -108,7 +107,7 @@ Partial Class _Default
     ''' posted quantities are restored before the click handlers read them.
     ''' </summary>
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        Dim counter As Integer=0
+        Dim code As Integer=0
         Dim co As New Common()
         Dim dsMainGroups As DataSet
 
@@ -121,17 +120,17 @@ Partial Class _Default
             End If
         End If
 
-        ' A non-numeric or empty code leaves counter at 0, keeping the default price column and no
+        ' A non-numeric or empty code leaves code at 0, keeping the default price column and no
         ' discount.
-        Integer.TryParse(tbCode.Value, counter)
-        If (counter>0) Then
+        Integer.TryParse(tbCode.Value, code)
+        If (code>0) Then
             Dim cs As Common.ResultStatus
             Dim res As Common.reservationEntry
 
-            Common.CheckCode(counter, cs)
+            Common.CheckCode(code, cs)
 
             If (cs<>Common.ResultStatus.Invalid) Then
-                res=Common.GetReservation(counter, True)
+                res=Common.GetReservation(code, True)
                 Dim partner As TPartner=co.GetPartnerDetails(m_dbApplication, res.PartnerID)
 
                 m_priceColumn=partner.PriceColumn
@@ -200,7 +199,7 @@ Partial Class _Default
         Dim orders As New Hashtable()
         Dim code As Integer
         Dim cmbQtty As DropDownList
-        Dim cytCell As Object
+        Dim qttyControl As Object
 
         Integer.TryParse(tbCode.Value, code)
 
@@ -215,9 +214,9 @@ Partial Class _Default
             End If
 
             For i As Integer=0 To menu.Rows.Count-1
-                cytCell=menu.Rows(i).FindControl("cmbQtty_" & CStr(i))
-                If Not cytCell Is Nothing Then
-                    cmbQtty=CType(cytCell, DropDownList)
+                qttyControl=menu.Rows(i).FindControl("cmbQtty_" & CStr(i))
+                If Not qttyControl Is Nothing Then
+                    cmbQtty=CType(qttyControl, DropDownList)
                 Else
                     Continue For
                 End If
@@ -228,7 +227,7 @@ Partial Class _Default
                     ' Price is read back from the displayed text, so it is the value rounded to
                     ' two decimals.
                     item.Price=CDbl(menu.Rows(i).Cells(2).InnerText)
-                    item.Qtty=CType(CType(menu.Rows(i).FindControl("cmbQtty_" & CStr(i)), DropDownList).SelectedValue, Double)
+                    item.Qtty=CType(cmbQtty.SelectedValue, Double)
                     ' Hashtable.Add throws if the same GoodID appears twice.
                     orders.Add(item.GoodID, item)
                 End If

@@ -58,8 +58,6 @@ Public Class _Default
         Dim goodsRow As HtmlTableRow
         Dim cmbQtty As DropDownList
 
-        Dim objCommon As New Common
-
         If m_dsGoods.Tables(0).DefaultView.Count <= 0 Then Return
 
         m_counter += 1
@@ -187,7 +185,7 @@ Public Class _Default
         Dim region() As String
         Dim objCommon As New Common
 
-        objCommon.LoadDatabase(m_dbApplication)
+        Common.LoadDatabase(m_dbApplication)
 
         Literal.Text = ""
 
@@ -302,21 +300,21 @@ Public Class _Default
                 data.GoodID = CType(menu.Rows(index).FindControl("hid_" & index), HiddenField).Value
                 data.Name = menu.Rows(index).Cells(1).InnerText
                 data.Price = CDbl(menu.Rows(index).Cells(2).InnerText)
-                data.Qtty = CType(menu.Rows(index).FindControl("cmbQtty_" & index), DropDownList).SelectedValue
+                data.Qtty = cmbQtty.SelectedValue
                 orders.Add(data.GoodID, data)
             End If
         Next
 
-        Dim setting As Common.reservationEntry
-        setting.OperatorID = Session("OperatorID")
-        setting.PartnerID = 1
+        Dim reservation As Common.reservationEntry
+        reservation.OperatorID = Session("OperatorID")
+        reservation.PartnerID = 1
         If cmbTable.SelectedValue = "" Then
             MessageBox(Resources.Resource.msgProblemSend)
             Return
         End If
-        setting.TableID = CType(cmbTable.SelectedValue, Integer)
+        reservation.TableID = CType(cmbTable.SelectedValue, Integer)
 
-        If objCommon.AddLightOrder(m_dbApplication, orders, setting) Then
+        If objCommon.AddLightOrder(m_dbApplication, orders, reservation) Then
             MessageBox(Resources.Resource.msgOrederSendShort)
         Else
             MessageBox(Resources.Resource.msgProblemSend)
@@ -329,7 +327,6 @@ Public Class _Default
         region = cmbRegions.SelectedItem.Text.Split("-")
         Dim myDataset As DataSet
 
-        region = cmbRegions.SelectedItem.Text.Split("-")
         myDataset = m_dbApplication.ExecuteDataset(tablesSql)
 
         myDataset.Tables(0).DefaultView.RowFilter = String.Format(tablesFilter, CInt(region(0)), CInt(region(1)))

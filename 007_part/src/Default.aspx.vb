@@ -81,7 +81,7 @@ Public Class _Default
 
                 tcVI = New HtmlTableCell
                 price = dr(2)
-                tcVI.InnerText = Format((price), "0.00")
+                tcVI.InnerText = Format(price, "0.00")
                 tcVI.Align = "right"
                 tcVI.Attributes.Add("class", "listItemsPrice")
                 trVI.Cells.Add(tcVI)
@@ -105,7 +105,7 @@ Public Class _Default
                 Else
                     ddlQuantity.SelectedIndex = 0
                 End If
-                ddlQuantity.Width = CInt("40")
+                ddlQuantity.Width = 40
                 tcVI.Controls.Add(ddlQuantity)
                 trVI.Cells.Add(tcVI)
 
@@ -121,7 +121,6 @@ Public Class _Default
         Dim chkItem As CheckBox
         Dim totalPrice As Double = 0
         Dim ordData As OrderData
-        Dim i As Integer = 0
         If Not m_orders Is Nothing AndAlso m_orders.Count > 0 Then
             trVI = New HtmlTableRow
             tcVI = New HtmlTableCell
@@ -150,7 +149,6 @@ Public Class _Default
                 chkItem.ID = "chkItem_" & ordData.GoodID
                 tcVI.Controls.Add(chkItem)
 
-                i += 1
                 tcVI.Align = "left"
                 trVI.Cells.Add(tcVI)
 
@@ -166,7 +164,7 @@ Public Class _Default
                 trVI.Cells.Add(tcVI)
 
                 tcVI = New HtmlTableCell
-                tcVI.InnerText = Format((ordData.Price), "0.00")
+                tcVI.InnerText = Format(ordData.Price, "0.00")
                 tcVI.Align = "right"
                 trVI.Cells.Add(tcVI)
                 trVI.Attributes.Add("class", "txtOrdersArea")
@@ -183,7 +181,7 @@ Public Class _Default
 
             trVI = New HtmlTableRow
             tcVI = New HtmlTableCell
-            tcVI.InnerText = Resources.Resource.strTotal & " " & Format(CDbl(totalPrice), "0.00") & " " & Resources.Resource.strCurrency
+            tcVI.InnerText = Resources.Resource.strTotal & " " & Format(totalPrice, "0.00") & " " & Resources.Resource.strCurrency
             tcVI.Align = "center"
             tcVI.ColSpan = 4
             trVI.Cells.Add(tcVI)
@@ -226,10 +224,10 @@ Public Class _Default
         Dim oCode As Integer = 0
         Int32.TryParse(tbCode.Value, oCode)
         Dim partner As TPartner
-        Dim expire As Common.ResultStatus
+        Dim status As Common.ResultStatus
         If oCode > 0 Then
-            Common.CheckCode(oCode, expire)
-            If expire <> Common.ResultStatus.Invalid Then
+            Common.CheckCode(oCode, status)
+            If status <> Common.ResultStatus.Invalid Then
                 partner = myCommon.GetPartnerDetails(m_dbApplication, Common.GetReservation(oCode, True).PartnerID)
                 m_priceColumn = partner.PriceColumn
                 m_discount = partner.Discount
@@ -298,32 +296,28 @@ Public Class _Default
 
     Protected Sub btnAdd_ServerClick(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) _
             Handles btnAdd.ServerClick
-        Dim myCommon As New Common
         Dim groupid As Integer = CType(hidGroupID.Value, Integer)
-        Dim goodCount As Object
+        Dim qttyControl As Object
         Dim ddl As WebControls.DropDownList
         Dim oneOrder As OrderData
         Dim oCode As Integer = 0
         Int32.TryParse(tbCode.Value, oCode)
-        Dim expire As Common.ResultStatus
-        If Common.CheckCode(oCode, expire) Then
+        Dim status As Common.ResultStatus
+        If Common.CheckCode(oCode, status) Then
             For i As Integer = 0 To listItems.Rows.Count - 1
 
-                goodCount = listItems.Rows(i).FindControl("cmbQtty_" & CType(groupid, String) & "_" & CType(i, String))
-                If Not goodCount Is Nothing Then
-                    ddl = CType(goodCount, WebControls.DropDownList)
+                qttyControl = listItems.Rows(i).FindControl("cmbQtty_" & groupid & "_" & i)
+                If Not qttyControl Is Nothing Then
+                    ddl = CType(qttyControl, WebControls.DropDownList)
                 Else
                     Continue For
                 End If
                 If CType(ddl.SelectedValue, Double) > 0 Then
-                    oneOrder.GoodID = CType(CType(listItems.Rows(i).FindControl( _
-                                                      "hid_" & CType(groupid, String) & "_" & CType(i, String)), _
+                    oneOrder.GoodID = CType(CType(listItems.Rows(i).FindControl("hid_" & groupid & "_" & i), _
                                                   HiddenField).Value, Integer)
                     oneOrder.Name = listItems.Rows(i).Cells(1).InnerText
                     oneOrder.Price = CType(listItems.Rows(i).Cells(2).InnerText, Double)
-                    oneOrder.Qtty = CType( _
-                        CType(listItems.Rows(i).FindControl("cmbQtty_" & CType(groupid, String) & "_" & CType(i, String)), _
-                              WebControls.DropDownList).SelectedValue, Double)
+                    oneOrder.Qtty = CType(ddl.SelectedValue, Double)
                     oneOrder.GoodGroupID = CType(hidGroupID.Value, Integer)
                     If (m_orders.Contains(oneOrder.GoodID)) Then
                         m_orders(oneOrder.GoodID) = oneOrder
@@ -335,19 +329,15 @@ Public Class _Default
             Me.Session.Item("orders") = m_orders
             Me.Session.Item("orderCode") = oCode
         Else
-            Select Case expire
+            Select Case status
                 Case Common.ResultStatus.Expired
                     MessageBox(Resources.Resource.msgCodeExpired)
-                    Exit Sub
                 Case Common.ResultStatus.Pending
                     MessageBox(Resources.Resource.msgPlsWait)
-                    Exit Sub
                 Case Else
                     MessageBox(Resources.Resource.msgInvalidCode)
-                    Exit Sub
             End Select
         End If
-        Exit Sub
     End Sub
 
     Protected Sub btnPayment_ServerClick(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) _
@@ -365,7 +355,6 @@ Public Class _Default
     Protected Sub btnDel_ServerClick(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) _
             Handles btnDel.ServerClick
         Dim ValuesToDelete As New ArrayList()
-        Dim myCommon As New Common
         Dim de As DictionaryEntry
         Dim i As Integer
 
@@ -403,14 +392,13 @@ Public Class _Default
 
     Protected Sub btnVIP_ServerClick(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) _
             Handles btnVIP.ServerClick
-        Dim myCommon As New Common
         Dim orderCode As Integer
         Int32.TryParse(tbCode.Value, orderCode)
 
-        Dim expire As Common.ResultStatus
-        Common.CheckCode(orderCode, expire)
+        Dim status As Common.ResultStatus
+        Common.CheckCode(orderCode, status)
 
-        If expire <> Common.ResultStatus.Invalid Then
+        If status <> Common.ResultStatus.Invalid Then
             Me.Session("orderCode") = orderCode
         Else
             MessageBox(Resources.Resource.msgOrderCode)
