@@ -1,7 +1,6 @@
 Imports System.Text
 Imports System.IO
 Imports System.Threading
-Imports Telbebex.CommonLanguage
 Imports System.Drawing.Printing
 Imports System.Windows.Forms
 Imports System.Drawing
@@ -905,7 +904,7 @@ Public Module CommonModule
         Static lttBar As Integer
         Static barValid As String
         Dim barChar As Char
-        Dim res As String = CStr(False)
+        Dim res As Boolean = False
 
         barChar = Chr(keyCode)
         'Reset buffer if has the time interval between keys is biger than 500 ms
@@ -918,13 +917,13 @@ Public Module CommonModule
             If keyCode = 13 Then
                 keyCode = 8
                 lttBar = 0
-                res = CStr(True)
+                res = True
                 barCode = barValid.Replace(ChrW(16), "")
             Else
                 barValid &= barChar
             End If
         End If
-        Return CBool(res)
+        Return res
     End Function
 
 

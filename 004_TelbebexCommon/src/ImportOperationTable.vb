@@ -89,8 +89,7 @@ Public Class ImportOperationTable
     End Function
 
     Protected Overrides Function NewRowFromBuilder(ByVal builder As DataRowBuilder) As DataRow
-        Dim rowCurrency As New ImportOperationRow(builder)
-        Return rowCurrency
+        Return New ImportOperationRow(builder)
     End Function
 End Class
 

@@ -112,7 +112,7 @@ Public Class NumberToText
 
                 strFromNumberToText = dig2word(value, Conv_Currency.RUB)
             ' Kenya gives English wording with Kenyan shilling names.
-            Case (TCountry.Kenya)
+            Case TCountry.Kenya
                 m_Language = Conv_Language.English
 
                 strFromNumberToText = dig2word(value, Conv_Currency.KSH)
@@ -328,10 +328,10 @@ Public Class NumberToText
             i = i - 100
         End If
 
-        Dim kropeikiSring As String = ""
+        Dim amountText As String = ""
 
         ' The main amount always uses the masculine forms.
-        kropeikiSring = Russian_num2str(rub, gend)
+        amountText = Russian_num2str(rub, gend)
 
         ' English takes the plural for anything above one. Without this, 21 would pick form 1 and
         ' read "twenty one euro". Zero still reaches the else branch and gets form 3.
@@ -343,7 +343,7 @@ Public Class NumberToText
             ' everything else, including 0 and 11 to 19, gives 3.
             add = CInt(IIf(add = 1, add, IIf(add > 1 And add < 5, 2, 3)))
         End If
-        kropeikiSring = (kropeikiSring & " " & numer(add - 1)).Replace("  ", " ")
+        amountText = (amountText & " " & numer(add - 1)).Replace("  ", " ")
 
 
         'ADD KOPEK IN THE TEXT
@@ -354,24 +354,24 @@ Public Class NumberToText
             ' Cents in words use the feminine for kopecks and the masculine otherwise. LCase
             ' undoes the capital letter that Russian_num2str puts first.
             If m_OddMoneyInWords Then
-                kropeikiSring = kropeikiSring & " " & LCase(Russian_num2str(i, IIf((currency = Conv_Currency.RUB), TGender.Female, TGender.Male))) & " " & numerKop(add - 1)
+                amountText = amountText & " " & LCase(Russian_num2str(i, IIf((currency = Conv_Currency.RUB), TGender.Female, TGender.Male))) & " " & numerKop(add - 1)
             Else
                 ' Digits carry no leading zero, so 5 cents prints as 5.
-                kropeikiSring = kropeikiSring & " " & Trim(CStr(i)) & " " & numerKop(add - 1)
+                amountText = amountText & " " & Trim(CStr(i)) & " " & numerKop(add - 1)
             End If
         Else
             ' With no cents, CutOffZero appends the fourth item (only, ровно). Otherwise the text
             ' gets 00 and the plural cent name.
             If m_CutOffZero Then
                 add = 4
-                kropeikiSring = kropeikiSring & " " & numerKop(add - 1)
+                amountText = amountText & " " & numerKop(add - 1)
             Else
                 add = 3
-                kropeikiSring = kropeikiSring & " 00 " & numerKop(add - 1)
+                amountText = amountText & " 00 " & numerKop(add - 1)
             End If
         End If
 
-        Return kropeikiSring
+        Return amountText
 
     End Function
 
@@ -600,7 +600,7 @@ Public Class NumberToText
         Dim Currency As String = ""
 
         Dim L1 As String
-        Dim currentThousandText As String
+        Dim resourceText As String
 
         Dim AddAnd As Boolean
 
@@ -613,31 +613,31 @@ Public Class NumberToText
         For i As Int32 = 0 To 9
             Select Case i
                 Case 0
-                    currentThousandText = rm.GetString("IDS_Ones")
+                    resourceText = rm.GetString("IDS_Ones")
                     ' The Split limit only caps each array. The resource must supply at least as
                     ' many items as the indexes below reach.
-                    Ones = currentThousandText.Split(New Char() {","c}, 10)
+                    Ones = resourceText.Split(New Char() {","c}, 10)
                 Case 1
-                    currentThousandText = rm.GetString("IDS_OnesCount")
-                    OnesCount = currentThousandText.Split(New Char() {","c}, 3)
+                    resourceText = rm.GetString("IDS_OnesCount")
+                    OnesCount = resourceText.Split(New Char() {","c}, 3)
                 Case 2
-                    currentThousandText = rm.GetString("IDS_OnesCountFem")
-                    OnesCountFem = currentThousandText.Split(New Char() {","c}, 3)
+                    resourceText = rm.GetString("IDS_OnesCountFem")
+                    OnesCountFem = resourceText.Split(New Char() {","c}, 3)
                 Case 4
-                    currentThousandText = rm.GetString("IDS_Teens")
-                    Teens = currentThousandText.Split(New Char() {","c}, 10)
+                    resourceText = rm.GetString("IDS_Teens")
+                    Teens = resourceText.Split(New Char() {","c}, 10)
                 Case 5
-                    currentThousandText = rm.GetString("IDS_Tens")
-                    Tens = currentThousandText.Split(New Char() {","c}, 9)
+                    resourceText = rm.GetString("IDS_Tens")
+                    Tens = resourceText.Split(New Char() {","c}, 9)
                 Case 6
-                    currentThousandText = rm.GetString("IDS_Hundrets")
-                    Hundrets = currentThousandText.Split(New Char() {","c}, 10)
+                    resourceText = rm.GetString("IDS_Hundrets")
+                    Hundrets = resourceText.Split(New Char() {","c}, 10)
                 Case 7
-                    currentThousandText = rm.GetString("IDS_Thousands")
-                    Thousands = currentThousandText.Split(New Char() {","c}, 7)
+                    resourceText = rm.GetString("IDS_Thousands")
+                    Thousands = resourceText.Split(New Char() {","c}, 7)
                 Case 8
-                    currentThousandText = rm.GetString("IDS_ThousandsCount")
-                    ThousandsCount = currentThousandText.Split(New Char() {","c}, 7)
+                    resourceText = rm.GetString("IDS_ThousandsCount")
+                    ThousandsCount = resourceText.Split(New Char() {","c}, 7)
                 Case 9
                     Currency = rm.GetString("IDS_Currency")
                     CurrencyCents = rm.GetString("IDS_CurrencyCents")
