@@ -25,14 +25,14 @@ dotnet build CyberCafe.sln -v q -nologo -clp:"ErrorsOnly;NoSummary"
 
 stop
 rm -rf "$site" && mkdir -p "$site/bin/bg" "$site/Config" "$site/Mobile" "$site/Service" "$site/Desktop" "$run/logs"
-for p in 001_part 002_ASP 003_part 005_part 006_part 007_part; do cp "$p"/src/bin/Debug/*.dll "$site/bin/"; done
-cp 003_part/src/bin/Debug/bg/*.dll "$site/bin/bg/"
-cp 001_part/src/*.aspx 002_ASP/src/Global.asax 002_ASP/src/Web.config "$site/"
-cp 001_part/src/Config/* stubs/database/LiteApp.config "$site/Config/"
-cp 005_part/src/*.aspx "$site/Mobile/"
-cp 006_part/src/*.aspx "$site/Service/"
-cp 007_part/src/*.aspx "$site/Desktop/"
-cp -r 007_part/src/images "$site/"
+for p in Root Global AppCode Mobile Service Desktop; do cp CyberCafe.$p/bin/Debug/*.dll "$site/bin/"; done
+cp CyberCafe.AppCode/bin/Debug/bg/*.dll "$site/bin/bg/"
+cp CyberCafe.Root/*.aspx CyberCafe.Global/Global.asax CyberCafe.Global/Web.config "$site/"
+cp CyberCafe.Root/Config/* stubs/database/LiteApp.config "$site/Config/"
+cp CyberCafe.Mobile/*.aspx "$site/Mobile/"
+cp CyberCafe.Service/*.aspx "$site/Service/"
+cp CyberCafe.Desktop/*.aspx "$site/Desktop/"
+cp -r CyberCafe.Desktop/images "$site/"
 
 cat > "$run/nginx.conf" <<CONF
 pid $run/nginx.pid;
