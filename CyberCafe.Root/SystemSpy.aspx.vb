@@ -74,43 +74,38 @@ Partial Public Class SystemSpy
         Dim sb As New StringBuilder
         Dim sbOrderCodes As New StringBuilder
 
-        If Request.UserHostAddress <> ConfigurationManager.AppSettings("PrintServerIP") Then
-            Response.Write("<center>" & Resources.Resource.msgNotAuthorized & "</center>")
-            Response.End()
-        Else
-            Dim reserves As Hashtable = Common.AllReservations
+        Dim reserves As Hashtable = Common.AllReservations
 
-            sb.Append("<fieldset>")
-            sb.Append(Resources.Resource.strServer & " " & Common.dbServerName & "<br />")
-            sb.Append(Resources.Resource.strUser & " " & Common.dbUserName & "<br />")
-            sb.Append(Resources.Resource.strDBtype & " " & dbTypeNames(CInt(Common.dbType)) & "<br />")
-            sb.Append(Resources.Resource.strDBname & " " & Common.dbName & "<br />")
-            sb.Append(Resources.Resource.strRoot & " " & Common.appPath & "<br />")
-            sb.Append(Resources.Resource.strCodeQtty & " " & reserves.Count & "<br />")
-            sb.Append("</fieldset>")
+        sb.Append("<fieldset>")
+        sb.Append(Resources.Resource.strServer & " " & Common.dbServerName & "<br />")
+        sb.Append(Resources.Resource.strUser & " " & Common.dbUserName & "<br />")
+        sb.Append(Resources.Resource.strDBtype & " " & dbTypeNames(CInt(Common.dbType)) & "<br />")
+        sb.Append(Resources.Resource.strDBname & " " & Common.dbName & "<br />")
+        sb.Append(Resources.Resource.strRoot & " " & Common.appPath & "<br />")
+        sb.Append(Resources.Resource.strCodeQtty & " " & reserves.Count & "<br />")
+        sb.Append("</fieldset>")
 
-            pnlSystemInfo.InnerHtml = sb.ToString()
+        pnlSystemInfo.InnerHtml = sb.ToString()
 
-            If (reserves.Count > 0) Then
-                sbOrderCodes.Append("<fieldset>")
-                sbOrderCodes.Append("<legend>")
-                sbOrderCodes.Append(Resources.Resource.msgOrderCode)
-                sbOrderCodes.Append("</legend>")
+        If (reserves.Count > 0) Then
+            sbOrderCodes.Append("<fieldset>")
+            sbOrderCodes.Append("<legend>")
+            sbOrderCodes.Append(Resources.Resource.msgOrderCode)
+            sbOrderCodes.Append("</legend>")
 
-                SyncLock reserves
-                    For Each entry As DictionaryEntry In reserves
-                        Dim reservation As Common.reservationEntry = DirectCast(entry.Value, Common.reservationEntry)
-                        Dim pcID As Integer = reservation.TableID
-                        sbOrderCodes.Append(entry.Key & " | " & GetTableName(pcID) & "<br />")
-                    Next
-                End SyncLock
+            SyncLock reserves
+                For Each entry As DictionaryEntry In reserves
+                    Dim reservation As Common.reservationEntry = DirectCast(entry.Value, Common.reservationEntry)
+                    Dim pcID As Integer = reservation.TableID
+                    sbOrderCodes.Append(entry.Key & " | " & GetTableName(pcID) & "<br />")
+                Next
+            End SyncLock
 
-                sbOrderCodes.Append("</fieldset>")
-                pnlOrderCodesInfo.InnerHtml = sbOrderCodes.ToString()
-            End If
-
-            MyBase.Page_PreRender(sender, e)
+            sbOrderCodes.Append("</fieldset>")
+            pnlOrderCodesInfo.InnerHtml = sbOrderCodes.ToString()
         End If
+
+        MyBase.Page_PreRender(sender, e)
     End Sub
 #End Region
 
