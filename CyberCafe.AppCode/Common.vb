@@ -443,7 +443,6 @@ Public Class Common
         Dim entry As reservationEntry
 
         cleanAfter = CInt(ConfigurationManager.AppSettings("CleanExpiredAfter"))
-        LoadDatabase(db)
         Do While True
             Try
                 If db Is Nothing Then LoadDatabase(db)
